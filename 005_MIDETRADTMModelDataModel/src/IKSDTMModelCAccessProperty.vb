@@ -67,7 +67,7 @@ Public Class CAccessProperty
         Dim strClass As String = m_Depend.Value.ToString()
         ' An empty access class is decided by the flag, not by the user table.
         If strClass = String.Empty Then Return m_bEmptyGranted
-        Return userLevelTable.IsDenied(astrUser, strClass)
+        Return Not userLevelTable.IsDenied(astrUser, strClass)
     End Function
 
     ''' <summary>
