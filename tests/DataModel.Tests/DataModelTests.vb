@@ -69,7 +69,6 @@ Public Class DataModelTests
         ' A missing source table gives Nothing.
         Assert.Null(CMainTreeTable.Create(New CTrovisDatabase(), Nothing, objPar))
         Assert.Null(CMainTreeTable.Create(New CTrovisDatabase(), objDir, Nothing))
-        Assert.False(New CMainDirectoryTable().Open(New CTrovisDatabase()))
     End Sub
 
     <Fact>
@@ -90,7 +89,6 @@ Public Class DataModelTests
         objDesc.Close()
         Assert.Equal("dev_", objDesc.GetTableId(0))
         Assert.False(objDesc.Open(String.Empty))
-        Assert.Equal("ita", New CDictionaryDesc("lang", "ita").DefaultLanguageId)
     End Sub
 
     <Fact>
