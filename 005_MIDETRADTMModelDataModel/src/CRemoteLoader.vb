@@ -251,7 +251,7 @@ Public Class CRemoteLoader
             End If
             Return True
         Catch err As Exception
-            LANTAVIA.Libraries.EventLog.CTraceLog.TraceErrorExceptionCC(m_EventLog, err.InnerException)
+            LANTAVIA.Libraries.EventLog.CTraceLog.TraceErrorExceptionCC(m_EventLog, If(err.InnerException, err))
             Exit Function
         End Try
     End Function

@@ -138,6 +138,9 @@ Public Class DataModelTests
         Assert.False(objLoader.InvokeFunction(objMethod, New Object() {New CAccessProperty("x", False), 1}, objRes))
         Assert.Equal("kept", objRes)
         Assert.Equal(EventLogLevel.lgError, objLog.m_Messages(5).Level)
+        ' An invocation that fails before the function runs is traced as well.
+        Assert.False(objLoader.InvokeFunction(objMethod, New Object() {1}, objRes))
+        Assert.Equal(7, objLog.m_Messages.Count)
     End Sub
 
     <Fact>
