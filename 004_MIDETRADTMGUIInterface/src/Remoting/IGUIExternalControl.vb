@@ -9,6 +9,11 @@ Namespace Remoting
     ''' </summary>
     Public Interface IGUIExternalControl
 
+        ''' <summary>
+        ''' the Windows Forms control that the host shows for the parameter or node
+        ''' </summary>
+        ReadOnly Property FormControl() As Control
+
     End Interface
 
 End Namespace
