@@ -510,9 +510,9 @@ namespace C1.Win.C1FlexGrid
 		}
 
 		/// <summary>
-		/// cell at a client point as (row, col), or (-1, -1)
+		/// cell at a client point as (X = col, Y = row), or (-1, -1)
 		/// </summary>
-		private Point CellAt(Point aPoint)
+		public Point CellAt(Point aPoint)
 		{
 			for (int lRow = 0; lRow < Rows.Count; lRow++)
 				for (int lCol = 0; lCol < Cols.Count; lCol++)
