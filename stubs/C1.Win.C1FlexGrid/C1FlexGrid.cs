@@ -469,13 +469,13 @@ namespace C1.Win.C1FlexGrid
 		}
 
 		/// <summary>
-		/// the style a cell is painted with: its own, its column's, or "Fixed" / "Normal"
+		/// the style a cell is painted with: its own, else "Fixed" in a header, else its column's or "Normal"
 		/// </summary>
 		private CellStyle StyleOf(int aRow, int aCol)
 		{
-			CellStyle lStyle = GetCellStyle(aRow, aCol) ?? Cols[aCol].Style;
-			if (lStyle == null) lStyle = Styles[(aRow < Rows.Fixed || aCol < Cols.Fixed) ? "Fixed" : "Normal"];
-			return lStyle;
+			CellStyle lStyle = GetCellStyle(aRow, aCol);
+			if (lStyle == null && (aRow < Rows.Fixed || aCol < Cols.Fixed)) lStyle = Styles["Fixed"];
+			return lStyle ?? Cols[aCol].Style ?? Styles["Normal"];
 		}
 
 		protected override void OnPaint(PaintEventArgs e)
