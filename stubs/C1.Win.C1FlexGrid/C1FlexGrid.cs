@@ -386,11 +386,13 @@ namespace C1.Win.C1FlexGrid
 		}
 
 		/// <summary>
-		/// opens the editor on a cell after BeforeEdit and StartEdit; false if one of them cancels
+		/// makes the cell current and opens its editor after BeforeEdit and StartEdit; false if one of them cancels
 		/// </summary>
 		public bool StartEditing(int aRow, int aCol)
 		{
 			if (!FinishEditing(false) || aRow < Rows.Fixed || aCol < Cols.Fixed || aRow >= Rows.Count || aCol >= Cols.Count) return false;
+			Select(aRow, aCol);
+			if (aRow != m_Row || aCol != m_Col) return false;
 			RowColEventArgs lArgs = new RowColEventArgs(aRow, aCol);
 			if (BeforeEdit != null) BeforeEdit(this, lArgs);
 			if (lArgs.Cancel) return false;
