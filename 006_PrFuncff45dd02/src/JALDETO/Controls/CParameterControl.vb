@@ -30,7 +30,7 @@ Namespace Global.JALDETO.GUI.Controls
 
         Private m_lblCaption As New Label
         Private m_tbxValue As New TextBox
-        Private m_cmbValue As New ComboBox
+        Private WithEvents m_cmbValue As New ComboBox
         Private m_lblUnit As New Label
 
         Private m_ControlType As e_ParamType = e_ParamType.FLOAT
