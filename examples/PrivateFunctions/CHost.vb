@@ -1,3 +1,4 @@
+' Example host for plug-in 006: the host's environment and communication, its own arguments and a field device stand-in.
 Imports System.Globalization
 Imports MIDETRA.DTM.Model.DataModel
 

@@ -1,0 +1,158 @@
+Imports System.Globalization
+Imports MIDETRA.DTM.Model.DataModel
+
+''' <summary>
+''' An argument whose value a function or panel can write back, kept as text.
+''' </summary>
+Public Class CArg
+    Inherits CValueArgument
+
+    Private m_strValue As String
+    Private m_strCommItem As String
+    Private m_strDefault As String
+    Private m_Flags As TTreeItemFlags
+
+    Public Sub New(ByVal astrValue As String, Optional ByVal astrCommItem As String = "", Optional ByVal astrDefault As String = "")
+        m_strValue = astrValue
+        m_strCommItem = astrCommItem
+        m_strDefault = astrDefault
+    End Sub
+
+    Public Overrides ReadOnly Property CommunicationItem() As String
+        Get
+            Return m_strCommItem
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property DefaultValue() As String
+        Get
+            Return m_strDefault
+        End Get
+    End Property
+
+    Public Overrides Property Value() As String
+        Get
+            Return m_strValue
+        End Get
+        Set(ByVal astrValue As String)
+            m_strValue = astrValue
+        End Set
+    End Property
+
+    Public Overrides Property DoubleValue() As Double
+        Get
+            Return Double.Parse(m_strValue, CultureInfo.InvariantCulture)
+        End Get
+        Set(ByVal afValue As Double)
+            m_strValue = afValue.ToString(CultureInfo.InvariantCulture)
+        End Set
+    End Property
+
+    Public Overrides Property IntValue() As Integer
+        Get
+            Return CInt(DoubleValue)
+        End Get
+        Set(ByVal anValue As Integer)
+            m_strValue = anValue.ToString()
+        End Set
+    End Property
+
+    Public Overrides Property TreeItemFlags() As TTreeItemFlags
+        Get
+            Return m_Flags
+        End Get
+        Set(ByVal aFlags As TTreeItemFlags)
+            m_Flags = aFlags
+        End Set
+    End Property
+End Class
+
+''' <summary>
+''' The host's side: records messages and connections, and keeps the panels' transactions until
+''' the test answers them from Device, one at a time.
+''' </summary>
+Public Class CTestHost
+    Implements IAppEnvironment, ICommunication, ICommunicationItemEventArgs
+
+    Public Action As TCurrentAction = TCurrentAction.caf_Nothing
+    Public ReadOnly Messages As New List(Of String)
+    Public ReadOnly Log As New List(Of String)
+    Public ReadOnly Device As New Dictionary(Of String, String)
+    Private ReadOnly m_Pending As New Queue(Of Object())
+    Private m_Items() As IFunctionArgument
+    Private m_bError As Boolean
+
+    Public ReadOnly Property AppPath() As String Implements IAppEnvironment.AppPath
+        Get
+            Return AppDomain.CurrentDomain.BaseDirectory
+        End Get
+    End Property
+
+    Public ReadOnly Property CurrentAction() As TCurrentAction Implements IAppEnvironment.CurrentAction
+        Get
+            Return Action
+        End Get
+    End Property
+
+    Public ReadOnly Property Language() As String Implements IAppEnvironment.Language
+        Get
+            Return "eng"
+        End Get
+    End Property
+
+    Public Function ShowMessage(ByVal astrText As String, ByVal astrCaption As String, ByVal aButtons As MessageBoxButtons, ByVal aIcon As MessageBoxIcon, ByVal aDefaultButton As MessageBoxDefaultButton) As DialogResult Implements IAppEnvironment.ShowMessage
+        Messages.Add(astrText)
+        Return DialogResult.OK
+    End Function
+
+    Public Function openConnection(ByVal aType As TValidateType) As Boolean Implements ICommunication.openConnection
+        Log.Add("open " & aType.ToString())
+        Return True
+    End Function
+
+    Public Sub closeConnection() Implements ICommunication.closeConnection
+        Log.Add("close")
+    End Sub
+
+    Public Sub readFromDevice(ByVal aItems() As IFunctionArgument, ByVal aClient As IExternGUIControl) Implements ICommunication.readFromDevice
+        Log.Add("read " & String.Join(",", Array.ConvertAll(aItems, Function(a) a.CommunicationItem)))
+        m_Pending.Enqueue(New Object() {aItems, aClient, False})
+    End Sub
+
+    Public Sub writeToDevice(ByVal aItems() As IFunctionArgument, ByVal aClient As IExternGUIControl) Implements ICommunication.writeToDevice
+        Log.Add("write " & aItems(0).CommunicationItem & "=" & aItems(0).Value)
+        m_Pending.Enqueue(New Object() {aItems, aClient, True})
+    End Sub
+
+    Public ReadOnly Property PendingCount() As Integer
+        Get
+            Return m_Pending.Count
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Answers the oldest transaction: a read takes the values from Device, a write stores them.
+    ''' </summary>
+    Public Sub Answer(Optional ByVal abError As Boolean = False)
+        Dim objRequest() As Object = m_Pending.Dequeue()
+        m_Items = CType(objRequest(0), IFunctionArgument())
+        m_bError = abError
+        For Each objItem As IFunctionArgument In m_Items
+            If abError Then Exit For
+            If CBool(objRequest(2)) Then Device(objItem.CommunicationItem) = objItem.Value Else objItem.Value = Device(objItem.CommunicationItem)
+        Next
+        CType(objRequest(1), IExternGUIControl).CommunicationFinished(Me)
+    End Sub
+
+    Public ReadOnly Property Items() As IFunctionArgument() Implements ICommunicationItemEventArgs.Items
+        Get
+            Return m_Items
+        End Get
+    End Property
+
+    Public ReadOnly Property ErrorOccured() As Boolean Implements ICommunicationItemEventArgs.ErrorOccured
+        Get
+            Return m_bError
+        End Get
+    End Property
+End Class
