@@ -4,7 +4,8 @@ namespace LANTAVIA.Libraries.Core
 {
 	/// <summary>
 	/// Tolerance used by CVariantValue.CompareInterval. The empty interval compares exactly; an
-	/// interval with an epsilon takes two numbers that differ by no more than it as pvEpsilon.
+	/// interval with an epsilon takes two numbers that differ by no more than it as pvEpsilon. An
+	/// empty value, such as text that did not parse, cannot be compared.
 	/// </summary>
 	[Serializable]
 	public class CValueInterval
@@ -20,6 +21,8 @@ namespace LANTAVIA.Libraries.Core
 
 		public CVariantValue.eCompare Compare(CVariantValue val1, CVariantValue val2)
 		{
+			if (val1.IsEmpty || val2.IsEmpty)
+				return CVariantValue.eCompare.pvNonCompare;
 			if (val1.DataType != val2.DataType)
 				return CVariantValue.eCompare.pvDiffTypes;
 

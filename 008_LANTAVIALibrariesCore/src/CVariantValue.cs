@@ -345,7 +345,7 @@ namespace LANTAVIA.Libraries.Core
 		/// <summary>
 		/// Normalises text to use '.' as the decimal point before it is parsed invariantly. With
 		/// one comma and no later point, the comma is the decimal, and "1.234,5" becomes "1234.5".
-		/// With several commas, they are the decimal mark only when a point follows them, and
+		/// Several commas are the decimal mark only when a point comes before them, so
 		/// "1,234,567.8" stays unchanged. In "1,234.5" the single comma comes before the point, so
 		/// the text is left as is.
 		/// </summary>
@@ -368,7 +368,7 @@ namespace LANTAVIA.Libraries.Core
 			}
 			else
 			{
-				bToChange = (nPoint != -1 && nPoint > nLastColon);
+				bToChange = (nPoint != -1 && nPoint < nLastColon);
 			}
 
 			if (bToChange == false)
@@ -484,8 +484,8 @@ namespace LANTAVIA.Libraries.Core
 
 		/// <summary>
 		/// String precision is the maximum length, so precision 3 turns "abcdef" into "abc".
-		/// Floating precision is a step size, so a step of 0.5 turns 2.3 into 2.5. A zero step on a
-		/// floating value divides by zero and gives NaN.
+		/// Floating precision is a step size, so a step of 0.5 turns 2.3 into 2.5. A zero step leaves
+		/// the value as it is.
 		/// </summary>
 		private static CVariantValue RoundPrecision(CVariantValue val)
 		{
@@ -503,11 +503,9 @@ namespace LANTAVIA.Libraries.Core
 
 				return new CVariantValue(valueString.Substring(0, precision), TypeCode.String);
 			}
-			else if (val.IsFloating)
+			else if (val.IsFloating && val.m_Precision != 0)
 			{
-				// The unboxing cast requires a boxed double, so a Single value here throws
-				// InvalidCastException.
-				double f = (double)val.m_Value;
+				double f = System.Convert.ToDouble(val.m_Value);
 				f = System.Math.Round(f / val.m_Precision) * val.m_Precision;
 				return new CVariantValue(f, val.DataType);
 			}
@@ -1191,13 +1189,13 @@ namespace LANTAVIA.Libraries.Core
 			{
 				return m_Precision;
 			}
-			// A negative value is reset to 0 and then overwritten by the next assignment, so
-			// negative precision is kept as given.
+			// A negative value is reset to 0.
 			set
 			{
 				if (value < 0)
 					m_Precision = 0;
-				m_Precision = value;
+				else
+					m_Precision = value;
 			}
 		}
 
@@ -1356,8 +1354,8 @@ namespace LANTAVIA.Libraries.Core
 
 		/// <summary>
 		/// Reads the bit at the offset and returns 1 or 0 in the requested type, or in this value's
-		/// type when type is Empty. Offset 0 and offsets at or above the width of the type always
-		/// give 0. For example, Byte 5 at offset 2 gives 1.
+		/// type when type is Empty. Offset 0 is the lowest bit; offsets at or above the width of the
+		/// type always give 0. For example, Byte 5 at offset 2 gives 1.
 		/// </summary>
 		public CVariantValue PleaseABit(short offset, TypeCode type)
 		{
@@ -1389,7 +1387,7 @@ namespace LANTAVIA.Libraries.Core
 			}
 
 			bool isSet = false;
-			if (offset > 0 && offset < nCount)
+			if (offset >= 0 && offset < nCount)
 			{
 				ulong offsetVal = (ulong)1 << offset;
 				isSet = ((offsetVal & ul) == offsetVal);
