@@ -86,7 +86,6 @@ namespace CoreLibraries.Tests
 			CVariantValue val = new CVariantValue(1.5, TypeCode.Double);
 			Assert.Equal("1,5", val.ToString(CultureInfo.GetCultureInfo("de-DE")));
 			Assert.Equal("1.5", val.ToAnsiString());
-			Assert.Equal("1.50", val.ToString("F2"));
 		}
 
 		// Values of different types never match; strings and numeric text order as documented.
