@@ -1,0 +1,127 @@
+Option Strict On
+
+Imports System.IO
+Imports Xunit.Abstractions
+Imports FFH1Channel
+Imports MIDETRA.DTM.DeviceDTM.Business
+Imports MIDETRA.DTM.FDT.Comm_FF
+Imports MIDETRA.DTM.FDT.Runtime
+Imports MIDETRA.DTM.FDT.Runtime.Comm
+Imports MIDETRA.DTM.Global.Tracing
+Imports MIDETRA.DTM.Model.CommunicationModel
+Imports MIDETRA.DTM.Model.CommunicationModel.FF
+Imports ST = MIDETRA.DTM.FDT.Runtime.Comm.CRTCommPacket.RTCommSchemaType
+
+''' <summary>Sessions of the DTM's communication controller against the FF H1 channel stand-in.</summary>
+Public Class SessionTests
+
+    Private m_Tracer As CTestTracer
+    Private m_Factory As New CFFProtocolFactory()
+
+    Public Sub New(ByVal aOutput As ITestOutputHelper)
+        m_Tracer = New CTestTracer(aOutput)
+    End Sub
+
+    Private Function Command(ByVal aContext As CRTContext, ByVal astrName As String, ByVal abDownload As Boolean) As CDtmCommand
+        Dim commands As CCommandList = CType(aContext.DataModel, CDtmDataModel).CommunicationModule.Commands
+        Return m_Factory.CreateCommandObject(commands.Find(Function(c As CCommand) c.Desc.Name = astrName), abDownload, aContext, Nothing)
+    End Function
+
+    ' job 7
+    <Fact>
+    Public Sub Session_ConnectsIdentifiesInitiatesAndDisconnects()
+        Dim context As CRTContext = NewDtm(m_Tracer, 20)
+        Dim protocol As CCommFFH1Protocol = CType(m_Factory.CreateCommProtocolObject(), CCommFFH1Protocol)
+        Dim controller As New CDtmCommController(context, protocol, New CFFH1Channel())
+        Assert.True(controller.Connect())
+        Assert.Equal("4D44540D02-0001", protocol.DeviceId)
+        Assert.False(protocol.ValidationNotFinished)
+        Assert.True(controller.Transact(Command(context, "PRIMARY_VALUE", False)))
+        Assert.True(controller.Disconnect())
+        Dim steps As String = String.Join("", m_Tracer.Messages)
+        For Each strElement As String In New String() {"ConnectRequest", "ConnectResponse", "SmIdentifyRequest", "SmIdentifyResponse", _
+                "FmsInitiateRequest", "FmsInitiateResponse", "FmsReadRequest", "FmsReadResponse", "DisconnectRequest", "DisconnectResponse"}
+            Assert.Contains("<" & strElement, steps)
+        Next
+        Assert.Equal(0, m_Tracer.Count(ITracer.RTSeverity.Error))
+
+        ' a device that does not answer at the node: the communication error is logged
+        Dim other As New CDtmCommController(NewDtm(m_Tracer, 21), m_Factory.CreateCommProtocolObject(), New CFFH1Channel())
+        Assert.False(other.Connect())
+        Assert.Contains(m_Tracer.Messages, Function(s As String) s.StartsWith("Error: Communication error NoResponse"))
+    End Sub
+
+    <Fact>
+    Public Sub ReadResponseXML_ChecksTheReferencesAndTheDeviceIdentity()
+        Dim context As CRTContext = NewDtm(m_Tracer, 20)
+        Dim protocol As CRTCommProtocol = m_Factory.CreateCommProtocolObject()
+        protocol.CreateRequestXML(context, ST.CONNECT_REQUEST, Nothing)
+        Assert.False(protocol.ReadResponseXML(context, ST.CONNECT_RESPONSE, Wrap("<ConnectResponse fftypes:communicationReference=""""/>"), Nothing))
+        Assert.True(protocol.ReadResponseXML(context, ST.CONNECT_RESPONSE, Wrap("<ConnectResponse fftypes:communicationReference=""{AAAAAAAA-0000-0000-0000-000000000001}""/>"), Nothing))
+        Assert.Contains("SmIdentifyRequest", protocol.CreateRequestXML(context, ST.INIT_REQUEST, Nothing))
+        Dim strEntry As String = "><SmIdentifyResponseEntry fdt:tag=""FT-4711"" fftypes:devID=""{0}""/></SmIdentifyResponse>"
+        Assert.False(protocol.ReadResponseXML(context, ST.INIT_RESPONSE, Wrap("<SmIdentifyResponse fftypes:communicationReference=""aaaaaaaa-0000-0000-0000-000000000002""" & String.Format(strEntry, "D1")), Nothing))
+        Assert.False(protocol.ReadResponseXML(context, ST.INIT_RESPONSE, Wrap("<SmIdentifyResponse fftypes:communicationReference=""aaaaaaaa-0000-0000-0000-000000000001""" & String.Format(strEntry, "")), Nothing))
+        Assert.True(protocol.ReadResponseXML(context, ST.INIT_RESPONSE, Wrap("<SmIdentifyResponse fftypes:communicationReference=""aaaaaaaa-0000-0000-0000-000000000001""" & String.Format(strEntry, "D1")), Nothing))
+        Assert.Contains("FmsInitiateRequest", protocol.CreateRequestXML(context, ST.INIT_REQUEST, Nothing))
+        Assert.False(protocol.ReadResponseXML(context, ST.INIT_RESPONSE, Wrap("<FmsInitiateResponse fftypes:communicationReference=""""/>"), Nothing))
+        Assert.True(protocol.ReadResponseXML(context, ST.INIT_RESPONSE, Wrap("<FmsInitiateResponse fftypes:communicationReference=""F1""/>"), Nothing))
+        Assert.Equal("", protocol.CreateRequestXML(context, ST.INIT_REQUEST, Nothing))
+        ' a response of another FMS connection is refused
+        Dim read As CDtmCommand = Command(context, "SETUP", False)
+        Assert.Contains("FmsReadRequest", protocol.CreateRequestXML(context, ST.TRANSACTION_REQUEST, read))
+        Assert.False(protocol.ReadResponseXML(context, ST.TRANSACTION_RESPONSE, Wrap("<FmsReadResponse fftypes:communicationReference=""F2""><fdt:CommunicationData byteArray=""00""/></FmsReadResponse>"), read))
+    End Sub
+
+    ' job 10
+    <Fact>
+    Public Sub Commands_ReadAndWriteTheDeviceObjects()
+        Dim context As CRTContext = NewDtm(m_Tracer, 20)
+        Dim channel As New CFFH1Channel()
+        Dim controller As New CDtmCommController(context, m_Factory.CreateCommProtocolObject(), channel)
+        Assert.True(controller.Connect())
+        Dim read As CDtmCommand = Command(context, "SETUP", False)
+        Assert.True(controller.Transact(read))
+        Assert.Equal(New Object() {2.5F, CUShort(16), CUInt(42), New Date(2024, 3, 15, 10, 30, 45, 500)}, _
+                     New Object() {read.Command.Value(0), read.Command.Value(1), read.Command.Value(2), read.Command.Value(3)})
+        Assert.Equal(New Byte() {0, 0}, read.Command.Status.RespCodes)
+        Assert.True(read.Command.Status.HasResponseData)
+
+        Dim write As CDtmCommand = m_Factory.CreateCommandObject(read.Command, True, context, Nothing)
+        read.Command.Value(0) = 7.25F
+        read.Command.Value(1) = CUShort(3)
+        read.Command.Value(2) = CUInt(100000)
+        read.Command.Value(3) = New Date(2025, 1, 2, 3, 4, 5)
+        Assert.True(controller.Transact(write))
+        Assert.Equal("40E80000000300"  & "0186A0" & "1388040382017D", CRTConvStr.ByteArrayToHexStr(channel.GetObject(1001)))
+        read.Command.Value(0) = Nothing
+        Assert.True(controller.Transact(read))
+        Assert.Equal(7.25F, read.Command.Value(0))
+        Assert.Equal(New Date(2025, 1, 2, 3, 4, 5), read.Command.Value(3))
+        Dim text As CDtmCommand = Command(context, "TAG_DESC", False)
+        Assert.True(controller.Transact(text))
+        Assert.Equal("Flow transmitter", text.Command.Value(0))
+
+        ' a transport failure: the session is gone
+        Assert.True(controller.Disconnect())
+        Assert.False(controller.Transact(read))
+        Assert.Equal(CInt(CRTCommPacket.RTCommErrorCode.NotConnected), read.Command.Status.CommunicationError)
+        Assert.Equal("Communication error NotConnected.", read.Command.Status.CommunicationErrorText)
+    End Sub
+
+    <Fact>
+    Public Sub Commands_AnIndexTheDeviceLacksGivesItsFFError()
+        Dim strFile As String = Path.GetTempFileName()
+        File.WriteAllText(strFile, "<Device nodeAddress=""20"" pdTag=""FT-4711"" deviceId=""D1""><Object index=""1000"" bytes=""00""/></Device>")
+        Dim context As CRTContext = NewDtm(m_Tracer, 20)
+        Dim controller As New CDtmCommController(context, m_Factory.CreateCommProtocolObject(), New CFFH1Channel(strFile))
+        Assert.True(controller.Connect())
+        Dim read As CDtmCommand = Command(context, "SETUP", False)
+        Assert.False(controller.Transact(read))
+        Assert.Equal(New Byte() {6, 7}, read.Command.Status.RespCodes)
+        Assert.Equal(0, read.Command.Status.CommunicationError)
+        Assert.Equal("No object at index 1001.", read.Command.Status.AdditionalDescription)
+        File.Delete(strFile)
+    End Sub
+
+End Class
