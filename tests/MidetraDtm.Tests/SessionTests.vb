@@ -49,6 +49,12 @@ Public Class SessionTests
         Dim other As New CDtmCommController(NewDtm(m_Tracer, 21), m_Factory.CreateCommProtocolObject(), New CFFH1Channel())
         Assert.False(other.Connect())
         Assert.Contains(m_Tracer.Messages, Function(s As String) s.StartsWith("Error: Communication error NoResponse"))
+
+        ' a validation command is read after FMS initiate, and the controller is told
+        Dim validation As CDtmCommand = Command(context, "PRIMARY_VALUE", False)
+        Assert.True(controller.Connect(New IRTCommand() {validation}))
+        Assert.Equal(100.0F, validation.Command.Value(0))
+        Assert.Contains("Info: Connection validated.", m_Tracer.Messages)
     End Sub
 
     <Fact>
@@ -86,12 +92,14 @@ Public Class SessionTests
                      New Object() {read.Command.Value(0), read.Command.Value(1), read.Command.Value(2), read.Command.Value(3)})
         Assert.Equal(New Byte() {0, 0}, read.Command.Status.RespCodes)
         Assert.True(read.Command.Status.HasResponseData)
+        m_Tracer.ReportMessage("Read: " & String.Join(", ", read.Command.Value(0), read.Command.Value(1), read.Command.Value(2), read.Command.Value(3)), ITracer.RTSeverity.Info)
 
         Dim write As CDtmCommand = m_Factory.CreateCommandObject(read.Command, True, context, Nothing)
         read.Command.Value(0) = 7.25F
         read.Command.Value(1) = CUShort(3)
         read.Command.Value(2) = CUInt(100000)
         read.Command.Value(3) = New Date(2025, 1, 2, 3, 4, 5)
+        m_Tracer.ReportMessage("Write: " & String.Join(", ", read.Command.Value(0), read.Command.Value(1), read.Command.Value(2), read.Command.Value(3)), ITracer.RTSeverity.Info)
         Assert.True(controller.Transact(write))
         Assert.Equal("40E80000000300"  & "0186A0" & "1388040382017D", CRTConvStr.ByteArrayToHexStr(channel.GetObject(1001)))
         read.Command.Value(0) = Nothing
