@@ -37,12 +37,6 @@ Namespace DeviceDTM.Business
             m_Channel = aChannel
         End Sub
 
-        Public ReadOnly Property Protocol() As CRTCommProtocol
-            Get
-                Return m_Protocol
-            End Get
-        End Property
-
         ''' <summary>
         ''' Connects and runs the init steps (SM identify, FMS initiate, then aValidationCommands)
         ''' until the protocol has no more; False, after disconnecting, where a step fails or the

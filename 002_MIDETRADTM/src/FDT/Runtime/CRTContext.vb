@@ -18,7 +18,6 @@ Namespace FDT.Runtime
         Public Const DICTIONARY_FILE As String = "RuntimeDictionary.xml"
         Public Const MODEL_DATABASE_FILE As String = "ModelDatabase.xml"
 
-        Private m_strInstallPath As String
         Private m_Tracer As ITracer
         Private m_XmlHelpers As CRTXmlHelpers
         Private m_DataModel As IRTDataModel = Nothing
@@ -31,7 +30,6 @@ Namespace FDT.Runtime
         ''' </summary>
         Public Sub New(ByVal astrInstallPath As String, ByVal aTracer As ITracer)
             If astrInstallPath Is Nothing Then astrInstallPath = AppDomain.CurrentDomain.BaseDirectory
-            m_strInstallPath = astrInstallPath
             m_Tracer = aTracer
             m_XmlHelpers = New CRTXmlHelpers(Path.Combine(astrInstallPath, CRTXmlHelpers.FORMS_FOLDER))
             Dim strFile As String = Path.Combine(astrInstallPath, DICTIONARY_FILE)
@@ -45,12 +43,6 @@ Namespace FDT.Runtime
             strFile = Path.Combine(astrInstallPath, MODEL_DATABASE_FILE)
             If File.Exists(strFile) Then m_ModelDatabase = CTrovisModelDatabase.Load(strFile)
         End Sub
-
-        Public ReadOnly Property InstallPath() As String
-            Get
-                Return m_strInstallPath
-            End Get
-        End Property
 
         Public Property DataModel() As IRTDataModel
             Get
