@@ -5,7 +5,6 @@ using System.Windows.Forms;
 using System.Drawing;
 using System.ComponentModel;
 using MIDETRA.DTM.FDT.Runtime;
-using MIDETRA.DTM.FDT.Common;
 using System.Reflection;
 using System.Runtime.InteropServices;
 using Microsoft.VisualBasic;
@@ -17,7 +16,6 @@ namespace ff45dd02_1_00
     using System.Windows.Forms;
     using MIDETRA.DTM.DeviceDTM.Presentation;
 
-    using MIDETRA.DTM.FDT.Common;
     using MIDETRA.DTM.FDT.Runtime;
     using MIDETRA.DTM.DeviceDTM.Business;
 

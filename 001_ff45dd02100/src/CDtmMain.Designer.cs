@@ -4,12 +4,8 @@ namespace ff45dd02_1_00
     using System.Windows.Forms;
     using System.Runtime.InteropServices;
     using Microsoft.VisualBasic;
-    using MIDETRA.DTM.Remoting.Interface;
-    using MIDETRA.DTM.FDT.Common;
     using MIDETRA.DTM.FDT.Runtime;
     using MIDETRA.DTM.DeviceDTM.Presentation;
-    using FF;
-    using MIDETRA.DTM.FDT.FDT_Common;
     
     [ComVisible(true), Guid("FA034E59-9AA6-468c-BE24-3F9141473E0C"), ClassInterface(ClassInterfaceType.None), ProgId("ff45dd02_1_00.CDtmMain")]
     [ComClass("FA034E59-9AA6-468c-BE24-3F9141473E0C", "5D6331D3-09CE-48e2-AAFB-70D7084526F7", "48CE2EB0-F5CC-4acf-87CE-FD3E5A7FE31A")]

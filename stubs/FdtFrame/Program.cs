@@ -1,0 +1,137 @@
+// Stand-in for the FDT frame application: the host program that creates a DTM by its ProgId,
+// initialises it as a new device instance, hands it the FF H1 communication channel, has it
+// read and write the device, shows its About box and its GUI control in the main window, and
+// registers or unregisters the DTM's classes. There is no COM here: a ProgId is looked up in the
+// assembly that its first part names.
+using System;
+using System.Drawing;
+using System.Reflection;
+using System.Runtime.InteropServices;
+using System.Windows.Forms;
+using JALDETO.DtmMainPrototypes;
+using MIDETRA.DTM.Global.Tracing;
+using Microsoft.Win32;
+
+namespace FdtFrame
+{
+    static class Program
+    {
+        const string DtmProgId = "ff45dd02_1_00.CDtmMain";
+        const string GuiProgId = "ff45dd02_1_00.CDtmGUIControl";
+
+        /// <summary>
+        /// FdtFrame [--register | --unregister] [--node n] [--selector n] [--pdtag t] [--vfdtag t]
+        ///          [--device file] [--write item=value] [--close-after seconds]
+        /// </summary>
+        [STAThread]
+        static int Main(string[] args)
+        {
+            string node = "20", selector = "0", pdTag = "", vfdTag = "", device = null, write = null, closeAfter = null;
+            bool register = false, unregister = false;
+            for (int i = 0; i < args.Length; i++)
+            {
+                string value = i + 1 < args.Length ? args[i + 1] : null;
+                switch (args[i])
+                {
+                    case "--register": register = true; continue;
+                    case "--unregister": unregister = true; continue;
+                    case "--node": node = value; break;
+                    case "--selector": selector = value; break;
+                    case "--pdtag": pdTag = value; break;
+                    case "--vfdtag": vfdTag = value; break;
+                    case "--device": device = value; break;
+                    case "--write": write = value; break;
+                    case "--close-after": closeAfter = value; break;
+                    default: Console.Error.WriteLine("unknown argument " + args[i]); return 2;
+                }
+                i++;
+            }
+
+            if (register || unregister)
+                return Registration(register);
+
+            CDtmMainPrototypeFF dtm = (CDtmMainPrototypeFF)CreateByProgId(DtmProgId);
+            dtm.RTContext.Tracer = new CFrameTracer();
+
+            ShowAbout(dtm, closeAfter);
+
+            return 0;
+        }
+
+        /// <summary>Creates the public class whose ProgId attribute is astrProgId.</summary>
+        static object CreateByProgId(string astrProgId)
+        {
+            Assembly assembly = Assembly.Load(astrProgId.Substring(0, astrProgId.LastIndexOf('.')));
+            foreach (Type type in assembly.GetExportedTypes())
+                if (Marshal.GenerateProgIdForType(type) == astrProgId)
+                    return Activator.CreateInstance(type);
+            throw new TypeLoadException("no class with ProgId " + astrProgId);
+        }
+
+        /// <summary>
+        /// What a COM registration does with the DTM's assembly: each public class's registration
+        /// function (a static method marked ComRegisterFunction or ComUnregisterFunction, in the
+        /// class or a base) is called with the class; the keys found afterwards are printed.
+        /// </summary>
+        static int Registration(bool abRegister)
+        {
+            Assembly assembly = Assembly.Load(DtmProgId.Substring(0, DtmProgId.LastIndexOf('.')));
+            Type attribute = abRegister ? typeof(ComRegisterFunctionAttribute) : typeof(ComUnregisterFunctionAttribute);
+            foreach (Type type in assembly.GetExportedTypes())
+            {
+                for (Type t = type; t != null; t = t.BaseType)
+                {
+                    MethodInfo method = Array.Find(t.GetMethods(BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Static | BindingFlags.DeclaredOnly),
+                                                   m => m.IsDefined(attribute, false));
+                    if (method == null) continue;
+                    method.Invoke(null, new object[] { type });
+                    string classKey = @"CLSID\" + type.GUID.ToString("B").ToUpperInvariant();
+                    Console.WriteLine("{0} {1}: HKCR\\{2} {3}", abRegister ? "registered" : "unregistered",
+                                      Marshal.GenerateProgIdForType(type), classKey, Registry.ClassesRoot.OpenSubKey(classKey) != null ? "present" : "absent");
+                    using (RegistryKey categories = Registry.ClassesRoot.OpenSubKey(classKey + @"\Implemented Categories"))
+                        if (categories != null)
+                            foreach (string category in categories.GetSubKeyNames())
+                                Console.WriteLine("  implemented category " + category);
+                    break;
+                }
+            }
+            return 0;
+        }
+
+        /// <summary>Calls the DTM's About box; prints its text and, for unattended runs, closes it.</summary>
+        static void ShowAbout(CDtmMainPrototypeFF aDtm, string astrCloseAfter)
+        {
+            Timer timer = new Timer { Interval = astrCloseAfter != null ? 1000 : 300 };
+            timer.Tick += delegate
+            {
+                foreach (Form form in Application.OpenForms)
+                {
+                    // Mono's message box keeps its text in this field
+                    FieldInfo text = form.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance);
+                    if (text == null) continue;
+                    timer.Stop();
+                    Console.WriteLine("About box \"{0}\": {1}", form.Text, text.GetValue(form));
+                    if (astrCloseAfter != null) form.Close();
+                    break;
+                }
+            };
+            timer.Start();
+            aDtm.AboutDialog();
+            timer.Dispose();
+        }
+    }
+
+    /// <summary>The frame's receiver of the DTM's errors and traces: prints them.</summary>
+    class CFrameTracer : ITracer
+    {
+        public void ReportMessage(string astrMessage, ITracer.RTSeverity aSeverity)
+        {
+            Console.WriteLine("DTM {0}: {1}", aSeverity, astrMessage);
+        }
+
+        public void ReportException(Exception ex)
+        {
+            Console.WriteLine("DTM exception: " + ex);
+        }
+    }
+}
