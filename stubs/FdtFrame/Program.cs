@@ -4,12 +4,16 @@
 // registers or unregisters the DTM's classes. There is no COM here: a ProgId is looked up in the
 // assembly that its first part names.
 using System;
+using System.Collections.Generic;
 using System.Drawing;
+using System.Globalization;
 using System.Reflection;
 using System.Runtime.InteropServices;
 using System.Windows.Forms;
 using JALDETO.DtmMainPrototypes;
+using FFH1Channel;
 using MIDETRA.DTM.Global.Tracing;
+using MIDETRA.DTM.Model.CommunicationModel;
 using Microsoft.Win32;
 
 namespace FdtFrame
@@ -51,11 +55,60 @@ namespace FdtFrame
                 return Registration(register);
 
             CDtmMainPrototypeFF dtm = (CDtmMainPrototypeFF)CreateByProgId(DtmProgId);
-            dtm.RTContext.Tracer = new CFrameTracer();
-
+            dtm.FrameTracer = new CFrameTracer();
             ShowAbout(dtm, closeAfter);
 
-            return 0;
+            dtm.InitNew(int.Parse(node), int.Parse(selector), pdTag, vfdTag);
+            dtm.SetCommunication(device != null ? new CFFH1Channel(device) : new CFFH1Channel());
+            bool ok = dtm.Upload();
+            PrintValues(dtm.Commands, "read");
+            if (ok && write != null)
+            {
+                string[] nameValue = write.Split(new char[] { '=' }, 2);
+                CCommand command = dtm.Commands.Find(c => c.Desc.Items.Exists(item => item.strName == nameValue[0]));
+                int index = command.Desc.Items.FindIndex(item => item.strName == nameValue[0]);
+                command.set_Value(index, Convert.ChangeType(nameValue[1], command.get_Value(index).GetType(), CultureInfo.InvariantCulture));
+                Console.WriteLine("write {0} = {1}: {2}", nameValue[0], nameValue[1], dtm.Download(command) ? "done" : "failed");
+                command.set_Value(index, null);
+                dtm.Upload();
+                PrintValues(new CCommand[] { command }, "read back");
+            }
+
+            Form frame = new Form();
+            Control gui = (Control)CreateByProgId(GuiProgId);
+            string assemblyName = (string)gui.GetType().GetProperty("AssemblyName").GetValue(gui, null);
+            Console.WriteLine("GUI control of " + assemblyName);
+            frame.Text = "FDT frame stand-in - " + assemblyName;
+            frame.ClientSize = new Size(776, 640);
+            gui.Dock = DockStyle.Fill;
+            frame.Controls.Add(gui);
+            if (closeAfter != null)
+            {
+                Timer close = new Timer { Interval = (int)(double.Parse(closeAfter, CultureInfo.InvariantCulture) * 1000) };
+                close.Tick += delegate { frame.Close(); };
+                close.Start();
+            }
+            Application.Run(frame);
+            return ok ? 0 : 1;
+        }
+
+        /// <summary>Prints each item of each command with its value, or the command's error status.</summary>
+        static void PrintValues(IEnumerable<CCommand> aCommands, string astrWhat)
+        {
+            foreach (CCommand command in aCommands)
+            {
+                CCommandStatus status = command.Status;
+                string result = status == null ? "no status" : status.CommunicationError != 0
+                    ? "communication error " + status.CommunicationError + " " + status.CommunicationErrorText
+                    : "response codes " + BitConverter.ToString(status.RespCodes) + " " + status.AdditionalDescription;
+                Console.WriteLine("{0} {1} (index {2}): {3}", astrWhat, command.Desc.Name, command.Address, result);
+                for (int i = 0; i < command.Desc.Items.Count; i++)
+                {
+                    object value = command.get_Value(i);
+                    Console.WriteLine("  {0} = {1}", command.Desc.Items[i].strName,
+                                      value is byte[] ? BitConverter.ToString((byte[])value) : Convert.ToString(value, CultureInfo.InvariantCulture));
+                }
+            }
         }
 
         /// <summary>Creates the public class whose ProgId attribute is astrProgId.</summary>
