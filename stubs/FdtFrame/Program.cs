@@ -61,7 +61,8 @@ namespace FdtFrame
             dtm.InitNew(int.Parse(node), int.Parse(selector), pdTag, vfdTag);
             dtm.SetCommunication(device != null ? new CFFH1Channel(device) : new CFFH1Channel());
             bool ok = dtm.Upload();
-            PrintValues(dtm.Commands, "read");
+            if (ok) PrintValues(dtm.Commands, "read");
+            else Console.WriteLine("read failed");
             if (ok && write != null)
             {
                 string[] nameValue = write.Split(new char[] { '=' }, 2);
@@ -79,8 +80,13 @@ namespace FdtFrame
             string assemblyName = (string)gui.GetType().GetProperty("AssemblyName").GetValue(gui, null);
             Console.WriteLine("GUI control of " + assemblyName);
             frame.Text = "FDT frame stand-in - " + assemblyName;
-            frame.ClientSize = new Size(776, 640);
-            gui.Dock = DockStyle.Fill;
+            // the control keeps its own size (776 x 640); a status line below it names its assembly
+            StatusStrip status = new StatusStrip();
+            status.Items.Add(assemblyName);
+            ((UserControl)gui).BorderStyle = BorderStyle.FixedSingle;
+            frame.ClientSize = new Size(gui.Width, gui.Height + status.Height);
+            gui.Dock = DockStyle.Top;
+            frame.Controls.Add(status);
             frame.Controls.Add(gui);
             if (closeAfter != null)
             {

@@ -1,0 +1,151 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Reflection;
+using System.Windows.Forms;
+using FFH1Channel;
+using ff45dd02_1_00;
+using MIDETRA.DTM.DeviceDTM.Business;
+using MIDETRA.DTM.Global.Tracing;
+using MIDETRA.DTM.Model.CommunicationModel;
+using Microsoft.Win32;
+using Xunit;
+
+namespace DtmMain.Tests
+{
+    /// <summary>The frame's part: keeps what the DTM traces and logs.</summary>
+    class CTestTracer : ITracer
+    {
+        public List<string> Messages = new List<string>();
+
+        public void ReportMessage(string astrMessage, ITracer.RTSeverity aSeverity)
+        {
+            Messages.Add(aSeverity + ": " + astrMessage);
+        }
+
+        public void ReportException(Exception ex)
+        {
+            ReportMessage(ex.ToString(), ITracer.RTSeverity.Error);
+        }
+    }
+
+    public class DtmMainTests
+    {
+        // job 1: the DTM builds its context from its installation folder
+        [Fact]
+        public void StartBuildsTheFFContextFromTheInstallationFolder()
+        {
+            CDtmMain dtm = new CDtmMain();
+
+            string folder = Path.GetDirectoryName(new Uri(typeof(CDtmMain).Assembly.CodeBase).LocalPath);
+            Assert.Equal(Path.Combine(folder, "ModelDatabase.xml"), dtm.RTContext.ModelDatabase.FileName);
+            CFFDtmDataModel dataModel = Assert.IsType<CFFDtmDataModel>(dtm.RTContext.DataModel);
+            Assert.IsType<CFFProtocolFactory>(dataModel.ProtocolFactory);
+        }
+
+        // job 2: the About box names the assembly version
+        [Fact]
+        public void AboutShowsTheAssemblyVersion()
+        {
+            string text = null;
+            Timer timer = new Timer { Interval = 200 };
+            timer.Tick += delegate
+            {
+                foreach (Form form in Application.OpenForms)
+                {
+                    FieldInfo field = form.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance);
+                    if (field == null) continue;
+                    timer.Stop();
+                    text = (string)field.GetValue(form);
+                    form.Close();
+                    break;
+                }
+            };
+            timer.Start();
+            new CDtmMain().AboutDialog();
+            timer.Dispose();
+
+            Assert.Equal("MIDETRA DTM Version: " + typeof(CDtmMain).Assembly.GetName().Version, text);
+        }
+
+        // job 3: the GUI control in a frame window
+        [Fact]
+        public void GuiControlShowsInTheFrameAndNamesItsAssembly()
+        {
+            using (Form frame = new Form())
+            using (CDtmGUIControl control = new CDtmGUIControl())
+            {
+                frame.Controls.Add(control);
+                frame.Show();
+                Assert.Equal(new System.Drawing.Size(776, 640), control.Size);
+                Assert.True(control.Visible);
+                Assert.Equal(typeof(CDtmGUIControl).Assembly.FullName, control.AssemblyName);
+            }
+        }
+
+        // job 4: registration writes the keys that unregistration removes
+        [Fact]
+        public void RegistrationWritesTheKeysThatUnregistrationRemoves()
+        {
+            string classKey = @"CLSID\{" + CDtmGUIControl.ClassId + "}";
+            CDtmGUIControl.RegisterFunction(typeof(CDtmGUIControl));
+            try
+            {
+                using (RegistryKey key = Registry.ClassesRoot.OpenSubKey(classKey))
+                {
+                    Assert.Equal(CDtmGUIControl.ProgIdId, key.OpenSubKey("ProgId").GetValue(""));
+                    Assert.Equal(2, key.OpenSubKey("Implemented Categories").SubKeyCount);
+                }
+                using (RegistryKey key = Registry.ClassesRoot.OpenSubKey(CDtmGUIControl.ProgIdId + @"\CLSID"))
+                    Assert.Equal(Guid.Parse(CDtmGUIControl.ClassId), Guid.Parse((string)key.GetValue("")));
+            }
+            finally
+            {
+                CDtmGUIControl.UnregisterFunction(typeof(CDtmGUIControl));
+            }
+            Assert.Null(Registry.ClassesRoot.OpenSubKey(classKey));
+            Assert.Null(Registry.ClassesRoot.OpenSubKey(CDtmGUIControl.ProgIdId));
+        }
+
+        // jobs 7 and 10 from the start: a new instance reads and writes the device behind the channel
+        [Fact]
+        public void StartReadsAndWritesTheDeviceObjects()
+        {
+            CTestTracer tracer = new CTestTracer();
+            CDtmMain dtm = new CDtmMain();
+            dtm.FrameTracer = tracer;
+            dtm.InitNew(20, 0, "", "");
+            CFFH1Channel channel = new CFFH1Channel();
+            dtm.SetCommunication(channel);
+
+            Assert.True(dtm.Upload());
+            CCommand setup = dtm.Commands.Find(c => c.Desc.Name == "SETUP");
+            Assert.Equal(100f, dtm.Commands.Find(c => c.Desc.Name == "PRIMARY_VALUE").get_Value(0));
+            Assert.Equal(2.5f, setup.get_Value(0));
+            Assert.Equal(new byte[] { 0, 0 }, setup.Status.RespCodes);
+
+            setup.set_Value(0, 7.25f);
+            Assert.True(dtm.Download(setup));
+            Assert.Equal(new byte[] { 0x40, 0xE8, 0, 0 }, new ArraySegment<byte>(channel.GetObject(1001), 0, 4));
+            setup.set_Value(0, null);
+            Assert.True(dtm.Upload());
+            Assert.Equal(7.25f, setup.get_Value(0));
+            Assert.DoesNotContain(tracer.Messages, m => m.StartsWith("Error"));
+        }
+
+        // a node the channel does not answer: no session, the communication error is logged to the frame
+        [Fact]
+        public void UnansweredNodeLogsTheCommunicationError()
+        {
+            CTestTracer tracer = new CTestTracer();
+            CDtmMain dtm = new CDtmMain();
+            dtm.FrameTracer = tracer;
+            dtm.InitNew(33, 0, "", "");
+            dtm.SetCommunication(new CFFH1Channel());
+
+            Assert.False(dtm.Upload());
+            Assert.Contains(tracer.Messages, m => m.StartsWith("Error: Communication error NoResponse"));
+            Assert.True(dtm.Commands.TrueForAll(c => c.Status == null && c.get_Value(0) == null));
+        }
+    }
+}
