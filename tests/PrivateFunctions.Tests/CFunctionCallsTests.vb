@@ -31,7 +31,7 @@ Public Class CFunctionCallsTests
         For nMismatch As Integer = -1 To 3
             Dim objArgs(3) As IFunctionArgument
             For i As Integer = 0 To 3
-                objArgs(i) = New CArg(If(i = nMismatch, "9", "1"), "", "1")
+                objArgs(i) = New CHostArgument(If(i = nMismatch, "9", "1"), "", "1")
             Next
             Dim objParams() As Object = {objArgs, m_Host}
             Dim objResult As Object = Nothing
@@ -60,7 +60,7 @@ Public Class CFunctionCallsTests
         CFunctionCalls.PostRead_AccessProtection(Args(&H80), m_Host)
         Assert.Equal("The device is write-locked: no parameter can be written.", Assert.Single(m_Host.Messages))
 
-        Dim objAccess As New CArg("133")
+        Dim objAccess As New CHostArgument("133")
         CFunctionCalls.PostWrite_WriteLock(Args(1, objAccess), m_Host)
         Assert.Equal(5, objAccess.IntValue)
         CFunctionCalls.PostWrite_WriteLock(Args(3, objAccess), m_Host)
@@ -93,30 +93,30 @@ Public Class CFunctionCallsTests
         Assert.DoesNotContain("target mode", m_Host.Messages(1))
 
         ' mode 0 also sets the array items, as PostRead_BlockMode does
-        Dim objItem As New CArg("0")
+        Dim objItem As New CHostArgument("0")
         CFunctionCalls.PostEdit_BlockMode(Args(0, 0, 0, 0, 0, objItem), m_Host)
         Assert.Equal(TTreeItemFlags.tif_ReadOnly, objItem.TreeItemFlags)
     End Sub
 
     <Fact()> _
     Public Sub PostRead_BlockMode_DisablesOrLocksArrayItemsByModeBits()
-        Dim objItems() As CArg = {New CArg("0"), New CArg("0"), New CArg("0"), New CArg("0")}
+        Dim objItems() As CHostArgument = {New CHostArgument("0"), New CHostArgument("0"), New CHostArgument("0"), New CHostArgument("0")}
         Dim objArgs() As IFunctionArgument = Args(0, 16, 0, 0, 2, objItems(0), objItems(1), objItems(2), objItems(3))
         objItems(0).TreeItemFlags = TTreeItemFlags.tif_ReadOnly
         CFunctionCalls.PostRead_BlockMode(objArgs, m_Host)
         Assert.Equal({TTreeItemFlags.tif_Disabled, TTreeItemFlags.tif_Disabled, TTreeItemFlags.tif_ReadOnly, TTreeItemFlags.tif_ReadOnly}, Array.ConvertAll(objItems, Function(a) a.TreeItemFlags))
 
-        objArgs(1) = New CArg("128")
+        objArgs(1) = New CHostArgument("128")
         CFunctionCalls.PostRead_BlockMode(objArgs, m_Host)
         Assert.All(objItems, Sub(a) Assert.Equal(TTreeItemFlags.tif_Disabled, a.TreeItemFlags))
 
-        objArgs(1) = New CArg("0")
+        objArgs(1) = New CHostArgument("0")
         CFunctionCalls.PostRead_BlockMode(objArgs, m_Host)
         Assert.All(objItems, Sub(a) Assert.Equal(TTreeItemFlags.tif_ReadOnly, a.TreeItemFlags))
 
         ' another execution mode leaves them
-        objArgs(0) = New CArg("1")
-        objArgs(1) = New CArg("128")
+        objArgs(0) = New CHostArgument("1")
+        objArgs(1) = New CHostArgument("128")
         CFunctionCalls.PostRead_BlockMode(objArgs, m_Host)
         Assert.All(objItems, Sub(a) Assert.Equal(TTreeItemFlags.tif_ReadOnly, a.TreeItemFlags))
     End Sub

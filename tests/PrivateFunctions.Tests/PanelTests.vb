@@ -8,9 +8,9 @@ Imports JALDETO.GUI.Controls
 Public Class PanelTests
 
     Private m_Host As New CTestHost
-    Private m_Access As New CArg("0", "ACCESS_PROTECTION")
-    Private m_WriteLock As New CArg("1", "WRITE_LOCK")
-    Private m_Password As New CArg("0", "SERVICE_PASSWORD")
+    Private m_Access As New CHostArgument("0", "ACCESS_PROTECTION")
+    Private m_WriteLock As New CHostArgument("1", "WRITE_LOCK")
+    Private m_Password As New CHostArgument("0", "SERVICE_PASSWORD")
 
     Private Function Protection(ByVal anMode As Integer, ByVal astrDeviceAccess As String) As CFFParameterProtection
         m_Host.Device("ACCESS_PROTECTION") = astrDeviceAccess
@@ -93,8 +93,8 @@ Public Class PanelTests
         For Each strItem As String In {"OUT_VALUE=12.5", "OUT_STATUS=128", "OUT_UNIT=1349", "RANGE_LOW=0", "RANGE_HIGH=40"}
             m_Host.Device(strItem.Split("="c)(0)) = strItem.Split("="c)(1)
         Next
-        Return CType(CFunctionCalls.ViewMeasurement(CFunctionCallsTests.Args("UNIT_TABLE", "CBOX_ValueStatus", New CArg("0", "OUT_VALUE"), _
-            New CArg("0", "OUT_STATUS"), New CArg("0", "RANGE_HIGH"), New CArg("0", "RANGE_LOW"), New CArg("0", "OUT_UNIT")), m_Host), CFFMeasurement)
+        Return CType(CFunctionCalls.ViewMeasurement(CFunctionCallsTests.Args("UNIT_TABLE", "CBOX_ValueStatus", New CHostArgument("0", "OUT_VALUE"), _
+            New CHostArgument("0", "OUT_STATUS"), New CHostArgument("0", "RANGE_HIGH"), New CHostArgument("0", "RANGE_LOW"), New CHostArgument("0", "OUT_UNIT")), m_Host), CFFMeasurement)
     End Function
 
     <Fact()> _
