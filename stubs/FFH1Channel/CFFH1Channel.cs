@@ -8,8 +8,8 @@ using System.Collections.Generic;
 using System.Globalization;
 using System.IO;
 using System.Security;
-using System.Text;
 using System.Xml;
+using MIDETRA.DTM.FDT.Runtime;
 using MIDETRA.DTM.FDT.Runtime.Comm;
 
 namespace FFH1Channel
@@ -42,7 +42,7 @@ namespace FFH1Channel
 			m_strPDTag = device.GetAttribute("pdTag");
 			m_strDeviceId = device.GetAttribute("deviceId");
 			foreach (XmlElement obj in device.GetElementsByTagName("Object"))
-				m_Objects[int.Parse(obj.GetAttribute("index"), CultureInfo.InvariantCulture)] = FromHex(obj.GetAttribute("bytes"));
+				m_Objects[int.Parse(obj.GetAttribute("index"), CultureInfo.InvariantCulture)] = CRTConvStr.HexStrToByteArray(obj.GetAttribute("bytes"), false);
 		}
 
 		/// <summary>The bytes the device holds at an index, null where it has none.</summary>
@@ -93,8 +93,8 @@ namespace FFH1Channel
 						return Response("FmsServiceError", strRef, "<OdErrorType><ErrorInfo errorClass=\"" + ERROR_CLASS_ACCESS + "\" errorCode=\"" + ERROR_CODE_NO_OBJECT
 							+ "\" additionalCode=\"0\" additionalDescription=\"No object at index " + nIndex + ".\"/></OdErrorType>");
 					if (request.LocalName == "FmsReadRequest")
-						return Response("FmsReadResponse", strRef, "<fdt:CommunicationData byteArray=\"" + ToHex(m_Objects[nIndex]) + "\"/>");
-					m_Objects[nIndex] = FromHex(((XmlElement)request.GetElementsByTagName("CommunicationData", FDT_NS)[0]).GetAttribute("byteArray"));
+						return Response("FmsReadResponse", strRef, "<fdt:CommunicationData byteArray=\"" + CRTConvStr.ByteArrayToHexStr(m_Objects[nIndex]) + "\"/>");
+					m_Objects[nIndex] = CRTConvStr.HexStrToByteArray(((XmlElement)request.GetElementsByTagName("CommunicationData", FDT_NS)[0]).GetAttribute("byteArray"), false);
 					return Response("FmsStandardResponse", strRef, "").Replace("<FmsStandardResponse ", "<FmsStandardResponse responseType=\"FmsWrite\" ");
 				default:
 					return CommunicationError("NoResponse", "No service " + request.LocalName + ".");
@@ -114,23 +114,6 @@ namespace FFH1Channel
 		private static string CommunicationError(string strError, string strDescription)
 		{
 			return ROOT + "<CommunicationError communicationError=\"" + strError + "\" description=\"" + SecurityElement.Escape(strDescription) + "\"/></FDT>";
-		}
-
-		private static byte[] FromHex(string strHex)
-		{
-			strHex = strHex.Replace(" ", "");
-			byte[] bytes = new byte[strHex.Length / 2];
-			for (int i = 0; i < bytes.Length; i++)
-				bytes[i] = Convert.ToByte(strHex.Substring(2 * i, 2), 16);
-			return bytes;
-		}
-
-		private static string ToHex(byte[] bytes)
-		{
-			StringBuilder text = new StringBuilder();
-			foreach (byte b in bytes)
-				text.Append(b.ToString("X2", CultureInfo.InvariantCulture));
-			return text.ToString();
 		}
 	}
 }
