@@ -210,11 +210,9 @@ Namespace Global.JALDETO.GUI.Controls
         ''' </summary>
         Public ReadOnly Property Proc() As String
             Get
-                Dim l_List(,) As String = ValueList()
-                For l_Row As Integer = 0 To l_List.GetLength(0) - 1
-                    If l_List(l_Row, 0) = m_IntValue.ToString Then Return ListText(l_Row)
-                Next
-                Return m_IntValue.ToString
+                Dim l_Row As Integer = ValueRow()
+                If l_Row < 0 Then Return m_IntValue.ToString
+                Return ListText(l_Row)
             End Get
         End Property
 
@@ -235,6 +233,15 @@ Namespace Global.JALDETO.GUI.Controls
                 m_ValueList = CUtils.ValueListToArray(CUtils.GetValueList(m_Edit, "Value", "Name", m_AppEnv))
             End If
             Return m_ValueList
+        End Function
+
+        ''' <summary>The row of the value list that holds IntValue, -1 where none.</summary>
+        Private Function ValueRow() As Integer
+            Dim l_List(,) As String = ValueList()
+            For l_Row As Integer = 0 To l_List.GetLength(0) - 1
+                If l_List(l_Row, 0) = m_IntValue.ToString Then Return l_Row
+            Next
+            Return -1
         End Function
 
         Private Function ListText(ByVal a_Row As Integer) As String
@@ -262,10 +269,7 @@ Namespace Global.JALDETO.GUI.Controls
                             m_cmbValue.Items.Add(ListText(l_Row))
                         Next
                     End If
-                    m_cmbValue.SelectedIndex = -1
-                    For l_Row As Integer = 0 To m_ValueList.GetLength(0) - 1
-                        If m_ValueList(l_Row, 0) = m_IntValue.ToString Then m_cmbValue.SelectedIndex = l_Row
-                    Next
+                    m_cmbValue.SelectedIndex = ValueRow()
             End Select
         End Sub
 
