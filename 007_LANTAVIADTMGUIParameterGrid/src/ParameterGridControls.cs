@@ -155,11 +155,6 @@ namespace LANTAVIA.DTM.GUI.ParameterGrid
 			Controls.Add(m_CloseButton);
 		}
 
-		public bool IsOpen
-		{
-			get { return m_DataControl != null; }
-		}
-
 		public void ShowControl(MIDETRA.DTM.GUI.Interface.IGUIDataControl aDataControl)
 		{
 			CloseControl();

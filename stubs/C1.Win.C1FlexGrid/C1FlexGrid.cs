@@ -51,29 +51,22 @@ namespace C1.Win.C1FlexGrid
 	/// </summary>
 	public class RangeEventArgs : EventArgs
 	{
-		public readonly CellRange OldRange;
-		public readonly CellRange NewRange;
 		public bool Cancel;
-		public RangeEventArgs(CellRange aOld, CellRange aNew) { OldRange = aOld; NewRange = aNew; }
 	}
 
 	/// <summary>
-	/// raised for every cell before it is painted; a handler may change Text, Image and Style,
-	/// or paint the cell itself and set Handled
+	/// raised for every cell before it is painted; a handler may change Text, Image and Style
 	/// </summary>
 	public class OwnerDrawCellEventArgs : EventArgs
 	{
 		public readonly int Row;
 		public readonly int Col;
-		public readonly Graphics Graphics;
-		public readonly Rectangle Bounds;
 		public CellStyle Style;
 		public string Text;
 		public Image Image;
-		public bool Handled;
-		public OwnerDrawCellEventArgs(Graphics aGraphics, int aRow, int aCol, Rectangle aBounds, CellStyle aStyle, string aText)
+		public OwnerDrawCellEventArgs(int aRow, int aCol, CellStyle aStyle, string aText)
 		{
-			Graphics = aGraphics; Row = aRow; Col = aCol; Bounds = aBounds; Style = aStyle; Text = aText;
+			Row = aRow; Col = aCol; Style = aStyle; Text = aText;
 		}
 	}
 
@@ -376,7 +369,7 @@ namespace C1.Win.C1FlexGrid
 		{
 			if (aRow == m_Row && aCol == m_Col) return;
 			FinishEditing(false);
-			RangeEventArgs lArgs = new RangeEventArgs(GetCellRange(m_Row, m_Col), GetCellRange(aRow, aCol));
+			RangeEventArgs lArgs = new RangeEventArgs();
 			if (BeforeRowColChange != null) BeforeRowColChange(this, lArgs);
 			if (lArgs.Cancel) return;
 			m_Row = aRow;
@@ -489,9 +482,8 @@ namespace C1.Win.C1FlexGrid
 					Rectangle lBounds = GetCellRect(lRow, lCol);
 					if (!lBounds.IntersectsWith(e.ClipRectangle)) continue;
 					object lValue = this[lRow, lCol];
-					OwnerDrawCellEventArgs lArgs = new OwnerDrawCellEventArgs(e.Graphics, lRow, lCol, lBounds, StyleOf(lRow, lCol), lValue is bool ? "" : Convert.ToString(lValue));
+					OwnerDrawCellEventArgs lArgs = new OwnerDrawCellEventArgs(lRow, lCol, StyleOf(lRow, lCol), lValue is bool ? "" : Convert.ToString(lValue));
 					if (OwnerDrawCell != null) OwnerDrawCell(this, lArgs);
-					if (lArgs.Handled) continue;
 					CellStyle lStyle = lArgs.Style;
 					Color lBack = lStyle.BackColor.IsEmpty ? (lNormal.BackColor.IsEmpty ? BackColor : lNormal.BackColor) : lStyle.BackColor;
 					Color lFore = lStyle.ForeColor.IsEmpty ? (lNormal.ForeColor.IsEmpty ? ForeColor : lNormal.ForeColor) : lStyle.ForeColor;
@@ -625,16 +617,14 @@ namespace C1.Win.C1FlexGrid
 
 		/// <summary>
 		/// follows the scroll position: moves the open editor with its cell and raises AfterScroll
-		/// with the old and new top left cells
 		/// </summary>
 		private void ScrollMoved()
 		{
 			if (AutoScrollPosition == m_ScrollPosition) return;
-			Point lOld = CellAt(Point.Empty);
 			m_ScrollPosition = AutoScrollPosition;
 			if (m_ActiveEditor != null) m_ActiveEditor.Bounds = GetCellRect(m_EditRow, m_EditCol);
 			Invalidate();
-			if (AfterScroll != null) AfterScroll(this, new RangeEventArgs(GetCellRange(lOld.Y, lOld.X), GetCellRange(CellAt(Point.Empty).Y, CellAt(Point.Empty).X)));
+			if (AfterScroll != null) AfterScroll(this, new RangeEventArgs());
 		}
 
 		protected override void OnResize(EventArgs e)
