@@ -11,9 +11,9 @@ namespace JALDETO.DtmMainPrototypes
     /// <summary>
     /// Base of the main class of an FF device DTM, the class the frame application creates. It builds
     /// the run-time context from the installation folder (FF protocol factory, FF data model, FF H1
-    /// protocol, model database) and offers the frame the initialisation of a new device instance,
-    /// the hand-over of the FF H1 channel, and the reading (upload) and writing (download) of the
-    /// device objects of the model database.
+    /// protocol, model database) and offers the frame the initialisation of a new device instance
+    /// or the load of a stored one, the hand-over of the FF H1 channel, and the reading (upload) and
+    /// writing (download) of the device objects of the model database.
     /// </summary>
     public abstract class CDtmMainPrototypeFF : ITracer
     {
@@ -54,6 +54,12 @@ namespace JALDETO.DtmMainPrototypes
             ((CDtmDataModel)m_RTContext.DataModel).InitNew(init);
         }
 
+        /// <summary>A stored device instance: its data by parameter name, as the frame kept it.</summary>
+        public void Load(CRTPropertyBag propertyBag)
+        {
+            ((CDtmDataModel)m_RTContext.DataModel).ReadFromPropBag(propertyBag);
+        }
+
         /// <summary>The FF H1 channel the frame hands over.</summary>
         public void SetCommunication(IRTCommChannel channel)
         {
@@ -66,13 +72,16 @@ namespace JALDETO.DtmMainPrototypes
             get { return ((CDtmDataModel)m_RTContext.DataModel).CommunicationModule.Commands; }
         }
 
-        /// <summary>Reads every device object in one session; False where the session or an object fails.</summary>
+        /// <summary>
+        /// Reads every device object in one session; False where the session fails or an object's
+        /// status holds a transport error or an FF error class and code.
+        /// </summary>
         public bool Upload()
         {
             return Transact(Commands, false);
         }
 
-        /// <summary>Writes the values of one device object.</summary>
+        /// <summary>Writes the values of one device object; False as for Upload.</summary>
         public bool Download(CCommand command)
         {
             return Transact(new CCommand[] { command }, true);
@@ -85,7 +94,8 @@ namespace JALDETO.DtmMainPrototypes
                 return false;
             bool ok = true;
             foreach (CCommand command in commands)
-                ok &= controller.Transact(m_ProtocolFactory.CreateCommandObject(command, download, m_RTContext, null));
+                ok &= controller.Transact(m_ProtocolFactory.CreateCommandObject(command, download, m_RTContext, null))
+                      && command.Status.CommunicationError == 0 && Array.TrueForAll(command.Status.RespCodes, code => code == 0);
             return controller.Disconnect() && ok;
         }
 

@@ -45,13 +45,6 @@ namespace FFH1Channel
 				m_Objects[int.Parse(obj.GetAttribute("index"), CultureInfo.InvariantCulture)] = CRTConvStr.HexStrToByteArray(obj.GetAttribute("bytes"), false);
 		}
 
-		/// <summary>The bytes the device holds at an index, null where it has none.</summary>
-		public byte[] GetObject(int nIndex)
-		{
-			byte[] bytes;
-			return m_Objects.TryGetValue(nIndex, out bytes) ? bytes : null;
-		}
-
 		public string Transact(string strRequestXml)
 		{
 			XmlDocument doc = new XmlDocument();

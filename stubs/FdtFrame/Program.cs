@@ -1,5 +1,6 @@
 // Stand-in for the FDT frame application: the host program that creates a DTM by its ProgId,
-// initialises it as a new device instance, hands it the FF H1 communication channel, has it
+// hands it its system tag, initialises it as a new device instance or loads it as a stored one
+// (a property bag built from the arguments), hands it the FF H1 communication channel, has it
 // read and write the device, shows its About box and its GUI control in the main window, and
 // registers or unregisters the DTM's classes. There is no COM here: a ProgId is looked up in the
 // assembly that its first part names.
@@ -12,6 +13,7 @@ using System.Runtime.InteropServices;
 using System.Windows.Forms;
 using JALDETO.DtmMainPrototypes;
 using FFH1Channel;
+using MIDETRA.DTM.FDT.Runtime;
 using MIDETRA.DTM.Global.Tracing;
 using MIDETRA.DTM.Model.CommunicationModel;
 using Microsoft.Win32;
@@ -25,13 +27,15 @@ namespace FdtFrame
 
         /// <summary>
         /// FdtFrame [--register | --unregister] [--node n] [--selector n] [--pdtag t] [--vfdtag t]
-        ///          [--device file] [--write item=value] [--close-after seconds]
+        ///          [--systemtag t] [--load [--udbinfo xml]] [--device file] [--write item=value]
+        ///          [--close-after seconds]
         /// </summary>
         [STAThread]
         static int Main(string[] args)
         {
             string node = "20", selector = "0", pdTag = "", vfdTag = "", device = null, write = null, closeAfter = null;
-            bool register = false, unregister = false;
+            string systemTag = Guid.NewGuid().ToString(), udbInfo = null;
+            bool register = false, unregister = false, load = false;
             for (int i = 0; i < args.Length; i++)
             {
                 string value = i + 1 < args.Length ? args[i + 1] : null;
@@ -39,6 +43,9 @@ namespace FdtFrame
                 {
                     case "--register": register = true; continue;
                     case "--unregister": unregister = true; continue;
+                    case "--load": load = true; continue;
+                    case "--systemtag": systemTag = value; break;
+                    case "--udbinfo": udbInfo = value; break;
                     case "--node": node = value; break;
                     case "--selector": selector = value; break;
                     case "--pdtag": pdTag = value; break;
@@ -58,22 +65,26 @@ namespace FdtFrame
             dtm.FrameTracer = new CFrameTracer();
             ShowAbout(dtm, closeAfter);
 
-            dtm.InitNew(int.Parse(node), int.Parse(selector), pdTag, vfdTag);
+            dtm.RTContext.SystemTag = systemTag;
+            if (load)
+            {
+                // the stored instance, by the parameter names of the DTM's data model
+                CRTPropertyBag bag = new CRTPropertyBag();
+                bag["_MAIN.NODENAME"] = pdTag;
+                bag["_MAIN.NODEID"] = int.Parse(node);
+                bag["_MAIN.SELECTOR"] = int.Parse(selector);
+                bag["_MAIN.VFDTAG"] = vfdTag;
+                if (udbInfo != null) bag["_MAIN.UDB_INFO"] = udbInfo;
+                dtm.Load(bag);
+            }
+            else
+                dtm.InitNew(int.Parse(node), int.Parse(selector), pdTag, vfdTag);
             dtm.SetCommunication(device != null ? new CFFH1Channel(device) : new CFFH1Channel());
             bool ok = dtm.Upload();
-            if (ok) PrintValues(dtm.Commands, "read");
-            else Console.WriteLine("read failed");
-            if (ok && write != null)
-            {
-                string[] nameValue = write.Split(new char[] { '=' }, 2);
-                CCommand command = dtm.Commands.Find(c => c.Desc.Items.Exists(item => item.strName == nameValue[0]));
-                int index = command.Desc.Items.FindIndex(item => item.strName == nameValue[0]);
-                command.set_Value(index, Convert.ChangeType(nameValue[1], command.get_Value(index).GetType(), CultureInfo.InvariantCulture));
-                Console.WriteLine("write {0} = {1}: {2}", nameValue[0], nameValue[1], dtm.Download(command) ? "done" : "failed");
-                command.set_Value(index, null);
-                dtm.Upload();
-                PrintValues(new CCommand[] { command }, "read back");
-            }
+            PrintValues(dtm.Commands, "read");
+            if (!ok) Console.WriteLine("read failed");
+            if (write != null)
+                Write(dtm, write);
 
             Form frame = new Form();
             Control gui = (Control)CreateByProgId(GuiProgId);
@@ -98,6 +109,40 @@ namespace FdtFrame
             return ok ? 0 : 1;
         }
 
+        /// <summary>
+        /// Writes item=value to the device object that holds the item, and reads it back; an unknown
+        /// item, or a value that does not fit its item's type, is reported and nothing written.
+        /// </summary>
+        static void Write(CDtmMainPrototypeFF aDtm, string astrItemValue)
+        {
+            string[] nameValue = astrItemValue.Split(new char[] { '=' }, 2);
+            CCommand command = aDtm.Commands.Find(c => c.Desc.Items.Exists(item => item.strName == nameValue[0]));
+            if (command == null || nameValue.Length < 2)
+            {
+                Console.WriteLine("write {0}: unknown item, nothing written", nameValue[0]);
+                return;
+            }
+            int index = command.Desc.Items.FindIndex(item => item.strName == nameValue[0]);
+            try
+            {
+                command.set_Value(index, Convert.ChangeType(nameValue[1], ItemTypes[(int)command.Desc.Items[index].eType], CultureInfo.InvariantCulture));
+            }
+            catch (Exception ex) when (ex is FormatException || ex is OverflowException || ex is InvalidCastException)
+            {
+                Console.WriteLine("write {0} = {1}: the value does not fit its item ({2}), nothing written", nameValue[0], nameValue[1], command.Desc.Items[index].eType);
+                return;
+            }
+            Console.WriteLine("write {0} = {1}: {2}", nameValue[0], nameValue[1], aDtm.Download(command) ? "done" : "failed");
+            PrintValues(new CCommand[] { command }, "write");
+            command.set_Value(index, null);
+            aDtm.Upload();
+            PrintValues(new CCommand[] { command }, "read back");
+        }
+
+        /// <summary>The type of an item's value, by its CCommandDataType.eDataType.</summary>
+        static readonly Type[] ItemTypes = { typeof(bool), typeof(sbyte), typeof(short), typeof(int), typeof(byte), typeof(ushort),
+                                             typeof(uint), typeof(float), typeof(double), typeof(string), typeof(byte[]), typeof(DateTime) };
+
         /// <summary>Prints each item of each command with its value, or the command's error status.</summary>
         static void PrintValues(IEnumerable<CCommand> aCommands, string astrWhat)
         {
@@ -108,6 +153,7 @@ namespace FdtFrame
                     ? "communication error " + status.CommunicationError + " " + status.CommunicationErrorText
                     : "response codes " + BitConverter.ToString(status.RespCodes) + " " + status.AdditionalDescription;
                 Console.WriteLine("{0} {1} (index {2}): {3}", astrWhat, command.Desc.Name, command.Address, result);
+                if (status == null) continue;
                 for (int i = 0; i < command.Desc.Items.Count; i++)
                 {
                     object value = command.get_Value(i);

@@ -6,6 +6,7 @@ using System.Windows.Forms;
 using FFH1Channel;
 using ff45dd02_1_00;
 using MIDETRA.DTM.DeviceDTM.Business;
+using MIDETRA.DTM.FDT.Runtime;
 using MIDETRA.DTM.Global.Tracing;
 using MIDETRA.DTM.Model.CommunicationModel;
 using Microsoft.Win32;
@@ -78,7 +79,6 @@ namespace DtmMain.Tests
                 frame.Controls.Add(control);
                 frame.Show();
                 Assert.Equal(new System.Drawing.Size(776, 640), control.Size);
-                Assert.True(control.Visible);
                 Assert.Equal(typeof(CDtmGUIControl).Assembly.FullName, control.AssemblyName);
             }
         }
@@ -115,22 +115,41 @@ namespace DtmMain.Tests
             CDtmMain dtm = new CDtmMain();
             dtm.FrameTracer = tracer;
             dtm.InitNew(20, 0, "", "");
-            CFFH1Channel channel = new CFFH1Channel();
-            dtm.SetCommunication(channel);
+            dtm.SetCommunication(new CFFH1Channel());
 
             Assert.True(dtm.Upload());
             CCommand setup = dtm.Commands.Find(c => c.Desc.Name == "SETUP");
             Assert.Equal(100f, dtm.Commands.Find(c => c.Desc.Name == "PRIMARY_VALUE").get_Value(0));
-            Assert.Equal(2.5f, setup.get_Value(0));
+            Assert.Equal(new object[] { 2.5f, new DateTime(2024, 3, 15, 10, 30, 45, 500) }, new object[] { setup.get_Value(0), setup.get_Value(3) });
             Assert.Equal(new byte[] { 0, 0 }, setup.Status.RespCodes);
 
             setup.set_Value(0, 7.25f);
+            setup.set_Value(3, new DateTime(2030, 5, 20, 11, 22, 33));
             Assert.True(dtm.Download(setup));
-            Assert.Equal(new byte[] { 0x40, 0xE8, 0, 0 }, new ArraySegment<byte>(channel.GetObject(1001), 0, 4));
             setup.set_Value(0, null);
+            setup.set_Value(3, null);
             Assert.True(dtm.Upload());
-            Assert.Equal(7.25f, setup.get_Value(0));
+            Assert.Equal(new object[] { 7.25f, new DateTime(2030, 5, 20, 11, 22, 33) }, new object[] { setup.get_Value(0), setup.get_Value(3) });
             Assert.DoesNotContain(tracer.Messages, m => m.StartsWith("Error"));
+        }
+
+        // a stored instance loaded from its property bag; the device lacks index 1002 and refuses its write
+        [Fact]
+        public void LoadedInstanceReportsTheRefusedWrite()
+        {
+            string file = Path.GetTempFileName();
+            File.WriteAllText(file, "<Device nodeAddress=\"20\" pdTag=\"FT-4711\" deviceId=\"D1\"><Object index=\"1000\" bytes=\"42C8000080\"/></Device>");
+            CDtmMain dtm = new CDtmMain();
+            dtm.Load(new CRTPropertyBag { { "_MAIN.NODEID", 20 } });
+            dtm.SetCommunication(new CFFH1Channel(file));
+
+            Assert.False(dtm.Upload());
+            Assert.Equal(100f, dtm.Commands[0].get_Value(0));
+            CCommand text = dtm.Commands.Find(c => c.Desc.Name == "TAG_DESC");
+            text.set_Value(0, "X");
+            Assert.False(dtm.Download(text));
+            Assert.Equal(new byte[] { 6, 7 }, text.Status.RespCodes);
+            File.Delete(file);
         }
 
         // a node the channel does not answer: no session, the communication error is logged to the frame

@@ -53,7 +53,7 @@ Public Class BusinessTests
         model(Key.DeviceDbKey) = "<Other/>"
         model(Key.DeviceDbKey) = " "
         Assert.Equal(strUdbInfo, model(Key.DeviceDbKey))
-        Assert.Equal(1, m_Tracer.Count(ITracer.RTSeverity.Error))
+        Assert.Equal(0, m_Tracer.Count(ITracer.RTSeverity.Error))
         model(Key.DeviceDbKey) = "<UDBInfo manufacturerId=""1"" deviceType=""2"" deviceRevision=""3""/>"
         Assert.Contains("deviceType=""2""", CStr(model(Key.DeviceDbKey)))
         Assert.Equal(3, model.CommunicationModule.Commands.Count)

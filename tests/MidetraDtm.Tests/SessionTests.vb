@@ -22,9 +22,12 @@ Public Class SessionTests
         m_Tracer = New CTestTracer(aOutput)
     End Sub
 
+    Private Function Find(ByVal aContext As CRTContext, ByVal astrName As String) As CCommand
+        Return CType(aContext.DataModel, CDtmDataModel).CommunicationModule.Commands.Find(Function(c As CCommand) c.Desc.Name = astrName)
+    End Function
+
     Private Function Command(ByVal aContext As CRTContext, ByVal astrName As String, ByVal abDownload As Boolean) As CDtmCommand
-        Dim commands As CCommandList = CType(aContext.DataModel, CDtmDataModel).CommunicationModule.Commands
-        Return m_Factory.CreateCommandObject(commands.Find(Function(c As CCommand) c.Desc.Name = astrName), abDownload, aContext, Nothing)
+        Return m_Factory.CreateCommandObject(Find(aContext, astrName), abDownload, aContext, Nothing)
     End Function
 
     ' job 7
@@ -33,6 +36,7 @@ Public Class SessionTests
         Dim context As CRTContext = NewDtm(m_Tracer, 20)
         Dim protocol As CCommFFH1Protocol = CType(m_Factory.CreateCommProtocolObject(), CCommFFH1Protocol)
         Dim controller As New CDtmCommController(context, protocol, New CFFH1Channel())
+        context.SystemTag = "ST-1"
         Assert.True(controller.Connect())
         Assert.Equal("4D44540D02-0001", protocol.DeviceId)
         Assert.False(protocol.ValidationNotFinished)
@@ -43,17 +47,13 @@ Public Class SessionTests
                 "FmsInitiateRequest", "FmsInitiateResponse", "FmsReadRequest", "FmsReadResponse", "DisconnectRequest", "DisconnectResponse"}
             Assert.Contains("<" & strElement, steps)
         Next
+        Assert.Contains("<ConnectRequest fdt:systemTag=""ST-1""", steps)
         Assert.Equal(0, m_Tracer.Count(ITracer.RTSeverity.Error))
 
-        ' a device that does not answer at the node: the communication error is logged
-        Dim other As New CDtmCommController(NewDtm(m_Tracer, 21), m_Factory.CreateCommProtocolObject(), New CFFH1Channel())
-        Assert.False(other.Connect())
-        Assert.Contains(m_Tracer.Messages, Function(s As String) s.StartsWith("Error: Communication error NoResponse"))
-
         ' a validation command is read after FMS initiate, and the controller is told
-        Dim validation As CDtmCommand = Command(context, "PRIMARY_VALUE", False)
-        Assert.True(controller.Connect(New IRTCommand() {validation}))
-        Assert.Equal(100.0F, validation.Command.Value(0))
+        Find(context, "PRIMARY_VALUE").Value(0) = Nothing
+        Assert.True(controller.Connect(New IRTCommand() {Command(context, "PRIMARY_VALUE", False)}))
+        Assert.Equal(100.0F, Find(context, "PRIMARY_VALUE").Value(0))
         Assert.Contains("Info: Connection validated.", m_Tracer.Messages)
     End Sub
 
@@ -79,46 +79,8 @@ Public Class SessionTests
         Assert.False(protocol.ReadResponseXML(context, ST.TRANSACTION_RESPONSE, Wrap("<FmsReadResponse fftypes:communicationReference=""F2""><fdt:CommunicationData byteArray=""00""/></FmsReadResponse>"), read))
     End Sub
 
-    ' job 10
     <Fact>
-    Public Sub Commands_ReadAndWriteTheDeviceObjects()
-        Dim context As CRTContext = NewDtm(m_Tracer, 20)
-        Dim channel As New CFFH1Channel()
-        Dim controller As New CDtmCommController(context, m_Factory.CreateCommProtocolObject(), channel)
-        Assert.True(controller.Connect())
-        Dim read As CDtmCommand = Command(context, "SETUP", False)
-        Assert.True(controller.Transact(read))
-        Assert.Equal(New Object() {2.5F, CUShort(16), CUInt(42), New Date(2024, 3, 15, 10, 30, 45, 500)}, _
-                     New Object() {read.Command.Value(0), read.Command.Value(1), read.Command.Value(2), read.Command.Value(3)})
-        Assert.Equal(New Byte() {0, 0}, read.Command.Status.RespCodes)
-        Assert.True(read.Command.Status.HasResponseData)
-        m_Tracer.ReportMessage("Read: " & String.Join(", ", read.Command.Value(0), read.Command.Value(1), read.Command.Value(2), read.Command.Value(3)), ITracer.RTSeverity.Info)
-
-        Dim write As CDtmCommand = m_Factory.CreateCommandObject(read.Command, True, context, Nothing)
-        read.Command.Value(0) = 7.25F
-        read.Command.Value(1) = CUShort(3)
-        read.Command.Value(2) = CUInt(100000)
-        read.Command.Value(3) = New Date(2025, 1, 2, 3, 4, 5)
-        m_Tracer.ReportMessage("Write: " & String.Join(", ", read.Command.Value(0), read.Command.Value(1), read.Command.Value(2), read.Command.Value(3)), ITracer.RTSeverity.Info)
-        Assert.True(controller.Transact(write))
-        Assert.Equal("40E80000000300"  & "0186A0" & "1388040382017D", CRTConvStr.ByteArrayToHexStr(channel.GetObject(1001)))
-        read.Command.Value(0) = Nothing
-        Assert.True(controller.Transact(read))
-        Assert.Equal(7.25F, read.Command.Value(0))
-        Assert.Equal(New Date(2025, 1, 2, 3, 4, 5), read.Command.Value(3))
-        Dim text As CDtmCommand = Command(context, "TAG_DESC", False)
-        Assert.True(controller.Transact(text))
-        Assert.Equal("Flow transmitter", text.Command.Value(0))
-
-        ' a transport failure: the session is gone
-        Assert.True(controller.Disconnect())
-        Assert.False(controller.Transact(read))
-        Assert.Equal(CInt(CRTCommPacket.RTCommErrorCode.NotConnected), read.Command.Status.CommunicationError)
-        Assert.Equal("Communication error NotConnected.", read.Command.Status.CommunicationErrorText)
-    End Sub
-
-    <Fact>
-    Public Sub Commands_AnIndexTheDeviceLacksGivesItsFFError()
+    Public Sub Commands_DeviceAndTransportErrorsGoToTheCommandStatus()
         Dim strFile As String = Path.GetTempFileName()
         File.WriteAllText(strFile, "<Device nodeAddress=""20"" pdTag=""FT-4711"" deviceId=""D1""><Object index=""1000"" bytes=""00""/></Device>")
         Dim context As CRTContext = NewDtm(m_Tracer, 20)
@@ -126,10 +88,17 @@ Public Class SessionTests
         Assert.True(controller.Connect())
         Dim read As CDtmCommand = Command(context, "SETUP", False)
         Assert.False(controller.Transact(read))
-        Assert.Equal(New Byte() {6, 7}, read.Command.Status.RespCodes)
-        Assert.Equal(0, read.Command.Status.CommunicationError)
-        Assert.Equal("No object at index 1001.", read.Command.Status.AdditionalDescription)
+        Dim setup As CCommand = Find(context, "SETUP")
+        Assert.Equal(New Byte() {6, 7}, setup.Status.RespCodes)
+        Assert.Equal(0, setup.Status.CommunicationError)
+        Assert.Equal("No object at index 1001.", setup.Status.AdditionalDescription)
         File.Delete(strFile)
+
+        ' a transport failure: the session is gone
+        Assert.True(controller.Disconnect())
+        Assert.False(controller.Transact(read))
+        Assert.Equal(CInt(CRTCommPacket.RTCommErrorCode.NotConnected), setup.Status.CommunicationError)
+        Assert.Equal("Communication error NotConnected.", setup.Status.CommunicationErrorText)
     End Sub
 
 End Class

@@ -10,17 +10,6 @@ Namespace DeviceDTM.Business
     ''' <summary>
     ''' The DTM's communication controller: runs a session of the protocol over the channel that
     ''' the frame hands over, sending each request XML and reading back its response XML.
-    ''' How to run a session (see the tests for a whole one):
-    '''   Dim factory As New CFFProtocolFactory()
-    '''   Dim context As New CRTContext(installPath, tracer)        ' forms, dictionary, model database
-    '''   context.DataModel = factory.CreateDataModelObject(context)
-    '''   CType(context.DataModel, CDtmDataModel).InitNew(init)     ' node name, node id, selector
-    '''   Dim controller As New CDtmCommController(context, factory.CreateCommProtocolObject(), channel)
-    '''   If controller.Connect() Then                                ' connect, SM identify, FMS initiate, validation
-    '''       Dim cmd As CCommand = CType(context.DataModel, CDtmDataModel).CommunicationModule.Commands(0)
-    '''       controller.Transact(factory.CreateCommandObject(cmd, False, context, Nothing))  ' read; True writes
-    '''       controller.Disconnect()
-    '''   End If
     ''' Each request and response XML is traced (Info) to the context's tracer, errors are logged to
     ''' it, and a command's result is in its CCommand.Status and values.
     ''' </summary>

@@ -36,12 +36,6 @@ Namespace DeviceDTM.Business
             End Get
         End Property
 
-        Public ReadOnly Property Command() As CCommand
-            Get
-                Return m_Command
-            End Get
-        End Property
-
         Protected MustOverride Function CreateCmdStatusFromErrorCode(ByVal aCommError As Integer) As CCommandStatus
         Protected MustOverride Function BuildRequestPacket(ByVal aRequestObj As CRTCommPacket, ByVal aDownload As Boolean) As Boolean
         Protected MustOverride Function EvaluateResponsePacket(ByVal aResponseObj As CRTCommPacket, ByVal aDownload As Boolean) As Boolean

@@ -109,7 +109,7 @@ Namespace DeviceDTM.Business
 
         ''' <summary>
         ''' True where astrXml is a UDBInfo element naming the device (manufacturer, device type
-        ''' and revision); anything else is logged and refused.
+        ''' and revision); anything else is refused without an error.
         ''' </summary>
         Public Function ReadUDBInfoFromXmlFragment(ByVal astrXml As String) As Boolean
             Try
@@ -120,9 +120,7 @@ Namespace DeviceDTM.Business
                     Next
                     Return True
                 End If
-                m_RTContext.LogErrorMessage(String.Format(m_RTContext.GetRuntimeDictionaryMessage("udb_info_invalid"), astrXml))
             Catch ex As Exception
-                m_RTContext.LogErrorMessage(String.Format(m_RTContext.GetRuntimeDictionaryMessage("udb_info_invalid"), astrXml) & " " & ex.Message)
             End Try
             Return False
         End Function

@@ -135,6 +135,7 @@ Namespace FDT.Comm_FF
                         m_VFDTag = CRTConvStr.NothingToEmptyString(CStr(aDm.DeviceData(IRTDataModel.RTDeviceDataKey.VfdTag)))
                         m_Selector = CInt(aDm.DeviceData(IRTDataModel.RTDeviceDataKey.Selector))
                         m_PDTag = CRTConvStr.NothingToEmptyString(CStr(aDm.DeviceData(IRTDataModel.RTDeviceDataKey.PDTag)))
+                        m_SystemTag = aRTContext.SystemTag
                         FillCommData()
                         sCreatedXml = m_FFH1CommReq.CreateXML(aRTContext, aCst)
                     Case CRTCommPacket.RTCommSchemaType.DISCONNECT_REQUEST

@@ -12,7 +12,7 @@ Namespace FDT.Runtime
         ''' <summary>
         ''' DateDLL: the seven octets of an FF date: milliseconds of the minute (two octets, high
         ''' first), minute, hour, day of week (bits 7-5, Monday 1) with day of month (bits 4-0),
-        ''' month, and years since 1900.
+        ''' month, and the year of the century (0..99 in bits 6-0), read back into 1950..2049.
         ''' </summary>
         Public Enum RTByteStreamDateCoding
             DateDLL = 0
@@ -61,13 +61,14 @@ Namespace FDT.Runtime
             Dim nMilliseconds As Integer = aDate.Second * 1000 + aDate.Millisecond
             Dim nDayOfWeek As Integer = If(aDate.DayOfWeek = DayOfWeek.Sunday, 7, CInt(aDate.DayOfWeek))
             Write(New Byte() {CByte(nMilliseconds >> 8), CByte(nMilliseconds And &HFF), CByte(aDate.Minute), CByte(aDate.Hour), _
-                              CByte((nDayOfWeek << 5) Or aDate.Day), CByte(aDate.Month), CByte(aDate.Year - 1900)})
+                              CByte((nDayOfWeek << 5) Or aDate.Day), CByte(aDate.Month), CByte(aDate.Year Mod 100)})
         End Sub
 
         Public Function ReadDate(ByVal aCoding As RTByteStreamDateCoding) As Date
             Dim b As Byte() = Read(7)
             Dim nMilliseconds As Integer = (CInt(b(0)) << 8) Or b(1)
-            Return New Date(1900 + (b(6) And &H7F), b(5) And &H3F, b(4) And &H1F, b(3) And &H1F, b(2) And &H3F, _
+            Dim nYear As Integer = b(6) And &H7F
+            Return New Date(If(nYear < 50, 2000, 1900) + nYear, b(5) And &H3F, b(4) And &H1F, b(3) And &H1F, b(2) And &H3F, _
                             nMilliseconds \ 1000, nMilliseconds Mod 1000)
         End Function
 

@@ -19,6 +19,7 @@ Namespace FDT.Runtime
         Public Const MODEL_DATABASE_FILE As String = "ModelDatabase.xml"
 
         Private m_Tracer As ITracer
+        Private m_SystemTag As String = String.Empty
         Private m_XmlHelpers As CRTXmlHelpers
         Private m_DataModel As IRTDataModel = Nothing
         Private m_ModelDatabase As CTrovisModelDatabase = Nothing
@@ -26,23 +27,28 @@ Namespace FDT.Runtime
 
         ''' <summary>
         ''' Reads the run-time dictionary, the XML forms and the model database from the
-        ''' installation folder (the folder of the application when Nothing).
+        ''' installation folder.
         ''' </summary>
         Public Sub New(ByVal astrInstallPath As String, ByVal aTracer As ITracer)
-            If astrInstallPath Is Nothing Then astrInstallPath = AppDomain.CurrentDomain.BaseDirectory
             m_Tracer = aTracer
             m_XmlHelpers = New CRTXmlHelpers(Path.Combine(astrInstallPath, CRTXmlHelpers.FORMS_FOLDER))
-            Dim strFile As String = Path.Combine(astrInstallPath, DICTIONARY_FILE)
-            If File.Exists(strFile) Then
-                Dim doc As New XmlDocument()
-                doc.Load(strFile)
-                For Each node As XmlElement In doc.DocumentElement.GetElementsByTagName("Text")
-                    m_Dictionary(node.GetAttribute("key")) = node.InnerText
-                Next
-            End If
-            strFile = Path.Combine(astrInstallPath, MODEL_DATABASE_FILE)
-            If File.Exists(strFile) Then m_ModelDatabase = CTrovisModelDatabase.Load(strFile)
+            Dim doc As New XmlDocument()
+            doc.Load(Path.Combine(astrInstallPath, DICTIONARY_FILE))
+            For Each node As XmlElement In doc.DocumentElement.GetElementsByTagName("Text")
+                m_Dictionary(node.GetAttribute("key")) = node.InnerText
+            Next
+            m_ModelDatabase = CTrovisModelDatabase.Load(Path.Combine(astrInstallPath, MODEL_DATABASE_FILE))
         End Sub
+
+        ''' <summary>The system tag that the frame gave the DTM instance; the connect request carries it.</summary>
+        Public Property SystemTag() As String
+            Get
+                Return m_SystemTag
+            End Get
+            Set(ByVal Value As String)
+                m_SystemTag = Value
+            End Set
+        End Property
 
         Public Property DataModel() As IRTDataModel
             Get
@@ -65,7 +71,7 @@ Namespace FDT.Runtime
             End Get
         End Property
 
-        ''' <summary>The DTM's model database of the device, Nothing where its file is missing.</summary>
+        ''' <summary>The DTM's model database of the device.</summary>
         Public ReadOnly Property ModelDatabase() As CTrovisModelDatabase
             Get
                 Return m_ModelDatabase

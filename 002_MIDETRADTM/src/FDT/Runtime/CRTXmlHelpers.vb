@@ -36,8 +36,7 @@ Namespace FDT.Runtime
         End Function
 
         ''' <summary>
-        ''' Writes aValue (bytes as hex text) escaped in place of %astrTag%: everywhere where
-        ''' abAll, else its first place.
+        ''' Writes aValue (bytes as hex text) escaped in place of %astrTag%, everywhere.
         ''' </summary>
         Public Sub ReplaceXMLFormTag(ByRef astrXml As String, ByVal astrTag As String, ByVal aValue As Object, ByVal abAll As Boolean)
             Dim strValue As String
@@ -47,13 +46,7 @@ Namespace FDT.Runtime
                 strValue = Convert.ToString(aValue, Globalization.CultureInfo.InvariantCulture)
             End If
             strValue = System.Security.SecurityElement.Escape(CRTConvStr.NothingToEmptyString(strValue))
-            Dim strTag As String = "%" & astrTag & "%"
-            If abAll Then
-                astrXml = astrXml.Replace(strTag, strValue)
-            Else
-                Dim nPos As Integer = astrXml.IndexOf(strTag, StringComparison.Ordinal)
-                If nPos >= 0 Then astrXml = astrXml.Substring(0, nPos) & strValue & astrXml.Substring(nPos + strTag.Length)
-            End If
+            astrXml = astrXml.Replace("%" & astrTag & "%", strValue)
         End Sub
 
         ''' <summary>
@@ -125,35 +118,31 @@ Namespace FDT.Runtime
         End Function
 
         ''' <summary>
-        ''' The element at astrPath below aNode: XPath through aNsMgr where given, else steps
-        ''' separated by "/", a prefixed step matching that namespace, a plain step any namespace.
+        ''' The element at astrPath below aNode: steps separated by "/", a prefixed step matching
+        ''' that namespace, a plain step any namespace.
         ''' A missing element throws where abRequired, else gives Nothing.
         ''' </summary>
         Public Function SelectSingleNode(ByVal aNode As XmlNode, ByVal astrPath As String, ByVal abRequired As Boolean, ByVal aNsMgr As XmlNamespaceManager) As XmlNode
             Dim node As XmlNode = aNode
-            If aNsMgr IsNot Nothing Then
-                node = aNode.SelectSingleNode(astrPath, aNsMgr)
-            Else
-                For Each strStep As String In astrPath.Split("/"c)
-                    Dim strLocal As String = strStep
-                    Dim strNamespace As String = Nothing
-                    Dim nColon As Integer = strStep.IndexOf(":"c)
-                    If nColon >= 0 Then
-                        strLocal = strStep.Substring(nColon + 1)
-                        strNamespace = node.GetNamespaceOfPrefix(strStep.Substring(0, nColon))
+            For Each strStep As String In astrPath.Split("/"c)
+                Dim strLocal As String = strStep
+                Dim strNamespace As String = Nothing
+                Dim nColon As Integer = strStep.IndexOf(":"c)
+                If nColon >= 0 Then
+                    strLocal = strStep.Substring(nColon + 1)
+                    strNamespace = node.GetNamespaceOfPrefix(strStep.Substring(0, nColon))
+                End If
+                Dim found As XmlNode = Nothing
+                For Each child As XmlNode In node.ChildNodes
+                    If child.NodeType = XmlNodeType.Element AndAlso child.LocalName = strLocal AndAlso _
+                       (strNamespace Is Nothing OrElse child.NamespaceURI = strNamespace) Then
+                        found = child
+                        Exit For
                     End If
-                    Dim found As XmlNode = Nothing
-                    For Each child As XmlNode In node.ChildNodes
-                        If child.NodeType = XmlNodeType.Element AndAlso child.LocalName = strLocal AndAlso _
-                           (strNamespace Is Nothing OrElse child.NamespaceURI = strNamespace) Then
-                            found = child
-                            Exit For
-                        End If
-                    Next
-                    node = found
-                    If node Is Nothing Then Exit For
                 Next
-            End If
+                node = found
+                If node Is Nothing Then Exit For
+            Next
             If node Is Nothing AndAlso abRequired Then Throw New XmlException("Element '" & astrPath & "' missing in '" & aNode.Name & "'.")
             Return node
         End Function

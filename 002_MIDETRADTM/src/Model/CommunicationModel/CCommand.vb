@@ -87,12 +87,6 @@ Public MustInherit Class CCommandStatus
     End Get
   End Property 'AdditionalDescription
 
-  Public ReadOnly Property HasResponseData() As Boolean
-    Get
-      Return m_bHasResponseData
-    End Get
-  End Property 'HasResponseData
-
   Public ReadOnly Property CommunicationError() As Integer
     Get
       Return m_CommunicationError
