@@ -131,15 +131,11 @@ namespace DtmMain.Tests
             Assert.True(dtm.Upload());
             Assert.Equal(new object[] { 7.25f, new DateTime(2030, 5, 20, 11, 22, 33) }, new object[] { setup.get_Value(0), setup.get_Value(3) });
             Assert.DoesNotContain(tracer.Messages, m => m.StartsWith("Error"));
-        }
 
-        // a stored instance loaded from its property bag; the device lacks index 1002 and refuses its write
-        [Fact]
-        public void LoadedInstanceReportsTheRefusedWrite()
-        {
+            // a stored instance loaded from its property bag; the device lacks index 1002 and refuses its write
             string file = Path.GetTempFileName();
             File.WriteAllText(file, "<Device nodeAddress=\"20\" pdTag=\"FT-4711\" deviceId=\"D1\"><Object index=\"1000\" bytes=\"42C8000080\"/></Device>");
-            CDtmMain dtm = new CDtmMain();
+            dtm = new CDtmMain();
             dtm.Load(new CRTPropertyBag { { "_MAIN.NODEID", 20 } });
             dtm.SetCommunication(new CFFH1Channel(file));
 
