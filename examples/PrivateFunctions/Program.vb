@@ -6,7 +6,8 @@ Imports LANTAVIA.Libraries.ProcessModel
 ''' Example of the host's part for the plug-in PrFunc_ff45dd02: loads it by name through
 ''' CRemoteLoader, calls its checks and conversions on arguments built here and prints the
 ''' results, then shows its ParameterProtection and ViewMeasurement panels in a window, filled from
-''' the device stand-in. With "--no-window" it stops after the printed part.
+''' the device stand-in. With "--no-window" it stops after the printed part; with "--password" the
+''' protection panel writes the service password instead of the write lock.
 ''' </summary>
 Module Program
 
@@ -85,11 +86,17 @@ Module Program
             .Add("OUT_VALUE", "0") : .Add("OUT_STATUS", "128") : .Add("OUT_UNIT", "1349") : .Add("RANGE_LOW", "0") : .Add("RANGE_HIGH", "40")
         End With
         m_Env.ShowMessageBoxes = True
-        Dim objProtection As IExternGUIControl = CType(Run("ParameterProtection", 0, New CHostArgument("0", "ACCESS_PROTECTION"), "BITS_AccessProtection", _
+        Dim objProtection As IExternGUIControl = CType(Run("ParameterProtection", If(Array.IndexOf(astrArgs, "--password") >= 0, 1, 0), New CHostArgument("0", "ACCESS_PROTECTION"), "BITS_AccessProtection", _
             New CHostArgument("1", "WRITE_LOCK"), "CBOX_WriteLocking", New CHostArgument("0", "SERVICE_PASSWORD")), IExternGUIControl)
         Dim objMeasurement As IExternGUIControl = CType(Run("ViewMeasurement", "UNIT_TABLE", "CBOX_ValueStatus", New CHostArgument("0", "OUT_VALUE"), _
             New CHostArgument("0", "OUT_STATUS"), New CHostArgument("0", "RANGE_HIGH"), New CHostArgument("0", "RANGE_LOW"), New CHostArgument("0", "OUT_UNIT")), IExternGUIControl)
-        AddHandler objProtection.UpdateDataFromExternalControl, Sub(c As IExternGUIControl) Console.WriteLine("  host: the protection panel changed its arguments")
+        ' The host tells each panel when it has handed it its arguments and when they have changed.
+        objProtection.UpdateDataToExternalControl()
+        objMeasurement.UpdateDataToExternalControl()
+        AddHandler objProtection.UpdateDataFromExternalControl, Sub(c As IExternGUIControl)
+                                                                    Console.WriteLine("  host: the protection panel changed its arguments")
+                                                                    c.UpdateDataToExternalControl()
+                                                                End Sub
 
         Dim objForm As New Form With {.Text = "PrFunc_ff45dd02 panels", .ClientSize = New Size(1420, 470)}
         Dim objPanel1 As Control = CType(objProtection, Control)
