@@ -113,19 +113,11 @@ End Class
 Public Class CTransaction
     Implements ICommunicationItemEventArgs
 
-    Private m_Items() As IFunctionArgument
     Private m_bError As Boolean
 
-    Public Sub New(ByVal aItems() As IFunctionArgument, ByVal abError As Boolean)
-        m_Items = aItems
+    Public Sub New(ByVal abError As Boolean)
         m_bError = abError
     End Sub
-
-    Public ReadOnly Property Items() As IFunctionArgument() Implements ICommunicationItemEventArgs.Items
-        Get
-            Return m_Items
-        End Get
-    End Property
 
     Public ReadOnly Property ErrorOccured() As Boolean Implements ICommunicationItemEventArgs.ErrorOccured
         Get
@@ -216,7 +208,7 @@ Public Class CHostEnvironment
                 bError = True
             End If
         Next
-        CType(objRequest(1), IExternGUIControl).CommunicationFinished(New CTransaction(objItems, bError))
+        CType(objRequest(1), IExternGUIControl).CommunicationFinished(New CTransaction(bError))
     End Sub
 
 End Class

@@ -10,7 +10,6 @@ Public Class CTestHost
     Public ReadOnly Log As New List(Of String)
     Public ReadOnly Device As New Dictionary(Of String, String)
     Private ReadOnly m_Pending As New Queue(Of Object())
-    Private m_Items() As IFunctionArgument
     Private m_bError As Boolean
 
     Public ReadOnly Property AppPath() As String Implements IAppEnvironment.AppPath
@@ -66,20 +65,14 @@ Public Class CTestHost
     ''' </summary>
     Public Sub Answer(Optional ByVal abError As Boolean = False)
         Dim objRequest() As Object = m_Pending.Dequeue()
-        m_Items = CType(objRequest(0), IFunctionArgument())
+        Dim objItems() As IFunctionArgument = CType(objRequest(0), IFunctionArgument())
         m_bError = abError
-        For Each objItem As IFunctionArgument In m_Items
+        For Each objItem As IFunctionArgument In objItems
             If abError Then Exit For
             If CBool(objRequest(2)) Then Device(objItem.CommunicationItem) = objItem.Value Else objItem.Value = Device(objItem.CommunicationItem)
         Next
         CType(objRequest(1), IExternGUIControl).CommunicationFinished(Me)
     End Sub
-
-    Public ReadOnly Property Items() As IFunctionArgument() Implements ICommunicationItemEventArgs.Items
-        Get
-            Return m_Items
-        End Get
-    End Property
 
     Public ReadOnly Property ErrorOccured() As Boolean Implements ICommunicationItemEventArgs.ErrorOccured
         Get

@@ -53,10 +53,9 @@ Namespace Global.MIDETRA.DTM.PrivateFunctions
     End Interface
 
     ''' <summary>
-    ''' The answer to one transaction: its arguments and whether it failed.
+    ''' The answer to one transaction: whether it failed.
     ''' </summary>
     Public Interface ICommunicationItemEventArgs
-        ReadOnly Property Items() As IFunctionArgument()
         ReadOnly Property ErrorOccured() As Boolean
     End Interface
 
