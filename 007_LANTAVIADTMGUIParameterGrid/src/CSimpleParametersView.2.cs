@@ -34,9 +34,11 @@ namespace LANTAVIA.DTM.GUI.ParameterGrid
 		private const string KEY_SHOW_INVISIBLE = "ShowInvisibleParameter";
 
 		/// <summary>
-		/// value taken from the editor by ValidateEdit, handed on by AfterEdit
+		/// value taken from the editor by ValidateEdit, handed on by AfterEdit if it differs from
+		/// m_StartValue, the editor's value when it opened
 		/// </summary>
 		private string m_EditValue;
+		private string m_StartValue;
 		/// <summary>
 		/// bitmaps of the icons drawn in the grid, by icon
 		/// </summary>
@@ -580,12 +582,11 @@ namespace LANTAVIA.DTM.GUI.ParameterGrid
 		}
 
 		/// <summary>
-		/// the editor of the parameter's style, filled with its value
+		/// the editor of the parameter's style, filled with its value, which m_StartValue notes
 		/// </summary>
 		private void gridParamView_StartEdit(object sender, RowColEventArgs e)
 		{
 			IGUIParameter lParameter = ParameterAt(e.Row);
-			m_EditValue = null;
 			switch (lParameter.Style) {
 			case ParameterStyle.Text:
 				CTextBox1.MaxLength = lParameter.TextLength > 0 ? lParameter.TextLength : 32767;
@@ -617,6 +618,8 @@ namespace LANTAVIA.DTM.GUI.ParameterGrid
 				gridParamView.Editor = CButton2;
 				break;
 			}
+			gridParamView_ValidateEdit(sender, new ValidateEditEventArgs(e.Row, e.Col));
+			m_StartValue = m_EditValue;
 		}
 
 		/// <summary>
@@ -646,14 +649,14 @@ namespace LANTAVIA.DTM.GUI.ParameterGrid
 		}
 
 		/// <summary>
-		/// a changed value goes to the originator; the row shows the parameter afterwards
+		/// a value the user changed goes to the originator; the row shows the parameter afterwards
 		/// </summary>
 		private void gridParamView_AfterEdit(object sender, RowColEventArgs e)
 		{
 			IGUIParameter lParameter = ParameterAt(e.Row);
 			string lstrValue = m_EditValue;
 			m_EditValue = null;
-			if (lstrValue != null && lstrValue != lParameter.Value)
+			if (lstrValue != null && lstrValue != m_StartValue)
 				m_Originator.EditParameter(lParameter, lstrValue);
 			FillRow(e.Row);
 		}

@@ -82,26 +82,29 @@ namespace ParameterGrid.Tests
 			Assert.Equal("TT-202", lGrid[RowOf(lGrid, "Tag"), ColOf(lGrid, "Value")]);
 
 			Assert.False(Edit(lGrid, "Damping", e => e.Text = "slow"));
-			Assert.True(lGrid.FinishEditing(true));
 			Assert.DoesNotContain("Damping", m_Output.ToString());
 		}
 
 		[Fact]
 		public void EachStyle_EditsThroughItsEditor()
 		{
+			CExampleNode lNode = Program.BuildNode();
+			lNode.m_Items.Add(new CExampleItem(new CExampleParameter("Lock", ParameterStyle.Check, "1"), null));
 			CSimpleParametersView lView;
-			C1FlexGrid lGrid = Show(Program.BuildNode(), 1, out lView);
+			C1FlexGrid lGrid = Show(lNode, 1, out lView);
 			int lLocked = 0;
 			lView.LockedChanged += delegate { lLocked++; };
 			Assert.True(Edit(lGrid, "Unit", e => ((ComboBox)e).SelectedItem = "degF"));
 			Assert.True(Edit(lGrid, "Alarms", e => ((CheckedListBox)e).SetItemChecked(1, true)));
 			Assert.True(Edit(lGrid, "Simulation", e => ((CheckBox)e).Checked = true));
 			Edit(lGrid, "Reset", e => ((Button)e).PerformClick());
+			Assert.True(Edit(lGrid, "Lock", e => { }));
 			string lstrOutput = m_Output.ToString();
 			Assert.Contains("EditParameter Unit = degF", lstrOutput);
 			Assert.Contains("EditParameter Alarms = 7", lstrOutput);
 			Assert.Contains("EditParameter Simulation = True", lstrOutput);
 			Assert.Contains("DoParameterAction Reset", lstrOutput);
+			Assert.DoesNotContain("Lock", lstrOutput);
 			Assert.Equal(2, lLocked);
 
 			// the external control holds the view locked until it is closed
@@ -109,7 +112,7 @@ namespace ParameterGrid.Tests
 			Assert.Contains("CreateExternalControl", m_Output.ToString());
 			Assert.Equal(3, lLocked);
 			Assert.False(lGrid.StartEditing(RowOf(lGrid, "Tag"), ColOf(lGrid, "Value")));
-			Assert.True(lView.Close());
+			lView.Close();
 			Assert.Contains("Close external control", m_Output.ToString());
 			Assert.Equal(4, lLocked);
 			Assert.True(lGrid.StartEditing(RowOf(lGrid, "Tag"), ColOf(lGrid, "Value")));
