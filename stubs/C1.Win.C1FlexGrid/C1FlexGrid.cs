@@ -15,12 +15,12 @@ namespace C1.Win.C1FlexGrid
 	/// <summary>
 	/// alignment of a cell's text
 	/// </summary>
-	public enum TextAlignEnum { LeftCenter, CenterCenter, RightCenter }
+	public enum TextAlignEnum { LeftCenter }
 
 	/// <summary>
 	/// which cell borders are drawn
 	/// </summary>
-	public enum BorderDirEnum { Horizontal, Vertical, Both }
+	public enum BorderDirEnum { }
 
 	public delegate void RowColEventHandler(object sender, RowColEventArgs e);
 	public delegate void RangeEventHandler(object sender, RangeEventArgs e);
@@ -35,7 +35,7 @@ namespace C1.Win.C1FlexGrid
 		public readonly int Row;
 		public readonly int Col;
 		public bool Cancel;
-		public RowColEventArgs(int aRow, int aCol) { Row = aRow; Col = aCol; }
+		internal RowColEventArgs(int aRow, int aCol) { Row = aRow; Col = aCol; }
 	}
 
 	/// <summary>
@@ -55,19 +55,14 @@ namespace C1.Win.C1FlexGrid
 	}
 
 	/// <summary>
-	/// raised for every cell before it is painted; a handler may change Text, Image and Style
+	/// raised for every cell before it is painted; a handler may set Image
 	/// </summary>
 	public class OwnerDrawCellEventArgs : EventArgs
 	{
 		public readonly int Row;
 		public readonly int Col;
-		public CellStyle Style;
-		public string Text;
 		public Image Image;
-		public OwnerDrawCellEventArgs(int aRow, int aCol, CellStyle aStyle, string aText)
-		{
-			Row = aRow; Col = aCol; Style = aStyle; Text = aText;
-		}
+		internal OwnerDrawCellEventArgs(int aRow, int aCol) { Row = aRow; Col = aCol; }
 	}
 
 	/// <summary>
@@ -76,14 +71,12 @@ namespace C1.Win.C1FlexGrid
 	/// </summary>
 	public class CellStyle
 	{
-		public readonly string Name;
 		public Color BackColor = Color.Empty;
 		public Color ForeColor = Color.Empty;
 		public Font Font;
 		public TextAlignEnum TextAlign = TextAlignEnum.LeftCenter;
-		internal CellStyle(string aName, CellStyle aBasedOn)
+		internal CellStyle(CellStyle aBasedOn)
 		{
-			Name = aName;
 			if (aBasedOn != null) {
 				BackColor = aBasedOn.BackColor; ForeColor = aBasedOn.ForeColor;
 				Font = aBasedOn.Font; TextAlign = aBasedOn.TextAlign;
@@ -104,7 +97,7 @@ namespace C1.Win.C1FlexGrid
 		/// </summary>
 		public CellStyle Add(string aName, CellStyle aBasedOn)
 		{
-			CellStyle lStyle = new CellStyle(aName, aBasedOn);
+			CellStyle lStyle = new CellStyle(aBasedOn);
 			m_Styles[aName] = lStyle;
 			return lStyle;
 		}
@@ -126,22 +119,21 @@ namespace C1.Win.C1FlexGrid
 	public class CellRange
 	{
 		private readonly C1FlexGrid m_Grid;
-		public readonly int TopRow, LeftCol, BottomRow, RightCol;
+		private readonly int m_TopRow, m_LeftCol, m_BottomRow, m_RightCol;
 		internal CellRange(C1FlexGrid aGrid, int aRow1, int aCol1, int aRow2, int aCol2)
 		{
 			m_Grid = aGrid;
-			TopRow = Math.Min(aRow1, aRow2); BottomRow = Math.Max(aRow1, aRow2);
-			LeftCol = Math.Min(aCol1, aCol2); RightCol = Math.Max(aCol1, aCol2);
+			m_TopRow = Math.Min(aRow1, aRow2); m_BottomRow = Math.Max(aRow1, aRow2);
+			m_LeftCol = Math.Min(aCol1, aCol2); m_RightCol = Math.Max(aCol1, aCol2);
 		}
 		/// <summary>
-		/// the own style of the top left cell; set gives every cell of the range the style
+		/// gives every cell of the range the style
 		/// </summary>
 		public CellStyle Style
 		{
-			get { return m_Grid.GetCellStyle(TopRow, LeftCol); }
 			set {
-				for (int lRow = TopRow; lRow <= BottomRow; lRow++)
-					for (int lCol = LeftCol; lCol <= RightCol; lCol++)
+				for (int lRow = m_TopRow; lRow <= m_BottomRow; lRow++)
+					for (int lCol = m_LeftCol; lCol <= m_RightCol; lCol++)
 						m_Grid.SetCellStyle(lRow, lCol, value);
 			}
 		}
@@ -164,7 +156,7 @@ namespace C1.Win.C1FlexGrid
 	public class Column
 	{
 		public int Width = -1;
-		public Type DataType;
+		internal Type DataType;
 		public CellStyle Style;
 	}
 
@@ -202,8 +194,6 @@ namespace C1.Win.C1FlexGrid
 		public readonly RowColCollection<Column> Cols;
 		public readonly CellStyleCollection Styles = new CellStyleCollection();
 		private bool m_ExtendLastCol;
-		private string m_ColumnInfo = "";
-		private string m_StyleInfo = "";
 		private int m_Row = -1;
 		private int m_Col = -1;
 		private Control m_Editor;
@@ -244,7 +234,7 @@ namespace C1.Win.C1FlexGrid
 		/// <summary>
 		/// the last column takes the width left over by the others
 		/// </summary>
-		public bool ExtendLastCol { get { return m_ExtendLastCol; } set { m_ExtendLastCol = value; LayoutChanged(); } }
+		public bool ExtendLastCol { set { m_ExtendLastCol = value; LayoutChanged(); } }
 
 		/// <summary>
 		/// columns as text: "count,fixed,...,Columns:" then per column "index{Width:n;...DataType:type;...}"
@@ -252,16 +242,14 @@ namespace C1.Win.C1FlexGrid
 		/// </summary>
 		public string ColumnInfo
 		{
-			get { return m_ColumnInfo; }
 			set {
-				m_ColumnInfo = value ?? "";
-				string[] lastrHead = m_ColumnInfo.Split(',');
+				string[] lastrHead = value.Split(',');
 				int lCount;
 				if (lastrHead.Length > 1 && int.TryParse(lastrHead[0], out lCount)) {
 					Cols.Count = lCount;
 					Cols.Fixed = int.Parse(lastrHead[1]);
 				}
-				foreach (Match lMatch in Regex.Matches(m_ColumnInfo, @"(\d+)\{([^\t]*)\}")) {
+				foreach (Match lMatch in Regex.Matches(value, @"(\d+)\{([^\t]*)\}")) {
 					int lCol = int.Parse(lMatch.Groups[1].Value);
 					if (lCol >= Cols.Count) continue;
 					Match lWidth = Regex.Match(lMatch.Groups[2].Value, @"Width:(\d+)");
@@ -278,10 +266,8 @@ namespace C1.Win.C1FlexGrid
 		/// </summary>
 		public string StyleInfo
 		{
-			get { return m_StyleInfo; }
 			set {
-				m_StyleInfo = value ?? "";
-				foreach (Match lMatch in Regex.Matches(m_StyleInfo, @"(\w+)\{([^\t]*)\}")) {
+				foreach (Match lMatch in Regex.Matches(value, @"(\w+)\{([^\t]*)\}")) {
 					CellStyle lStyle = Styles[lMatch.Groups[1].Value];
 					foreach (string lstrPart in lMatch.Groups[2].Value.Split(';')) {
 						int lColon = lstrPart.IndexOf(':');
@@ -321,7 +307,6 @@ namespace C1.Win.C1FlexGrid
 			}
 		}
 
-		public CellRange GetCellRange(int aRow, int aCol) { return new CellRange(this, aRow, aCol, aRow, aCol); }
 		public CellRange GetCellRange(int aRow1, int aCol1, int aRow2, int aCol2) { return new CellRange(this, aRow1, aCol1, aRow2, aCol2); }
 
 		/// <summary>
@@ -344,7 +329,6 @@ namespace C1.Win.C1FlexGrid
 		/// current cell
 		/// </summary>
 		public int Row { get { return m_Row; } }
-		public int Col { get { return m_Col; } }
 
 		/// <summary>
 		/// the control that edits the next cell; null edits the cell text in the grid's own text box
@@ -354,7 +338,7 @@ namespace C1.Win.C1FlexGrid
 		/// <summary>
 		/// bounds of a cell in client coordinates
 		/// </summary>
-		public Rectangle GetCellRect(int aRow, int aCol)
+		private Rectangle GetCellRect(int aRow, int aCol)
 		{
 			int lY = m_ScrollPosition.Y, lX = m_ScrollPosition.X;
 			for (int lRow = 0; lRow < aRow; lRow++) lY += RowHeight(lRow);
@@ -363,12 +347,12 @@ namespace C1.Win.C1FlexGrid
 		}
 
 		/// <summary>
-		/// makes a cell current, unless a BeforeRowColChange handler cancels; raises EnterCell
+		/// makes a cell current, unless its editor's value is refused or a BeforeRowColChange handler
+		/// cancels; raises EnterCell
 		/// </summary>
-		public void Select(int aRow, int aCol)
+		private void Select(int aRow, int aCol)
 		{
-			if (aRow == m_Row && aCol == m_Col) return;
-			FinishEditing(false);
+			if ((aRow == m_Row && aCol == m_Col) || !FinishEditing(false)) return;
 			RangeEventArgs lArgs = new RangeEventArgs();
 			if (BeforeRowColChange != null) BeforeRowColChange(this, lArgs);
 			if (lArgs.Cancel) return;
@@ -430,7 +414,7 @@ namespace C1.Win.C1FlexGrid
 		/// <summary>
 		/// sets a column as wide as its widest text
 		/// </summary>
-		public void AutoSizeCol(int aCol)
+		private void AutoSizeCol(int aCol)
 		{
 			int lWidth = 10;
 			using (Graphics lGraphics = CreateGraphics())
@@ -482,9 +466,9 @@ namespace C1.Win.C1FlexGrid
 					Rectangle lBounds = GetCellRect(lRow, lCol);
 					if (!lBounds.IntersectsWith(e.ClipRectangle)) continue;
 					object lValue = this[lRow, lCol];
-					OwnerDrawCellEventArgs lArgs = new OwnerDrawCellEventArgs(lRow, lCol, StyleOf(lRow, lCol), lValue is bool ? "" : Convert.ToString(lValue));
+					OwnerDrawCellEventArgs lArgs = new OwnerDrawCellEventArgs(lRow, lCol);
 					if (OwnerDrawCell != null) OwnerDrawCell(this, lArgs);
-					CellStyle lStyle = lArgs.Style;
+					CellStyle lStyle = StyleOf(lRow, lCol);
 					Color lBack = lStyle.BackColor.IsEmpty ? (lNormal.BackColor.IsEmpty ? BackColor : lNormal.BackColor) : lStyle.BackColor;
 					Color lFore = lStyle.ForeColor.IsEmpty ? (lNormal.ForeColor.IsEmpty ? ForeColor : lNormal.ForeColor) : lStyle.ForeColor;
 					using (Brush lBrush = new SolidBrush(lBack)) e.Graphics.FillRectangle(lBrush, lBounds);
@@ -495,8 +479,7 @@ namespace C1.Win.C1FlexGrid
 					}
 					if (lValue is bool)
 						ControlPaint.DrawCheckBox(e.Graphics, lBounds.X + (lBounds.Width - 13) / 2, lBounds.Y + (lBounds.Height - 13) / 2, 13, 13, (bool)lValue ? ButtonState.Checked : ButtonState.Normal);
-					TextFormatFlags lAlign = lStyle.TextAlign == TextAlignEnum.RightCenter ? TextFormatFlags.Right : lStyle.TextAlign == TextAlignEnum.CenterCenter ? TextFormatFlags.HorizontalCenter : TextFormatFlags.Left;
-					TextRenderer.DrawText(e.Graphics, lArgs.Text, lStyle.Font ?? lNormal.Font ?? Font, lText, lFore, lAlign | TextFormatFlags.VerticalCenter | TextFormatFlags.EndEllipsis);
+					TextRenderer.DrawText(e.Graphics, lValue is bool ? "" : Convert.ToString(lValue), lStyle.Font ?? lNormal.Font ?? Font, lText, lFore, TextFormatFlags.VerticalCenter | TextFormatFlags.EndEllipsis);
 					e.Graphics.DrawRectangle(SystemPens.ControlLight, lBounds.X, lBounds.Y, lBounds.Width - 1, lBounds.Height - 1);
 					if (lRow == m_Row && lCol == m_Col && Focused) ControlPaint.DrawFocusRectangle(e.Graphics, lBounds);
 				}
@@ -529,7 +512,9 @@ namespace C1.Win.C1FlexGrid
 
 		protected override void OnMouseDown(MouseEventArgs e)
 		{
-			Focus();
+			// a refused value keeps the focus in its editor
+			if (FinishEditing(false)) Focus();
+			else m_ActiveEditor.Focus();
 			if (e.Button == MouseButtons.Left) {
 				m_ResizeCol = ColBorderAt(e.Location);
 				Point lCell = CellAt(e.Location);
@@ -594,7 +579,7 @@ namespace C1.Win.C1FlexGrid
 
 		private void Editor_KeyDown(object sender, KeyEventArgs e)
 		{
-			if (e.KeyCode == Keys.Enter) { FinishEditing(false); Focus(); }
+			if (e.KeyCode == Keys.Enter) { if (FinishEditing(false)) Focus(); }
 			else if (e.KeyCode == Keys.Escape) { FinishEditing(true); Focus(); }
 		}
 
