@@ -100,8 +100,8 @@ namespace ff45dd02_1_00
         public static new void RegisterFunction(Type t)
         {
             // Runs during COM registration, which adds the FDT registration for this type under
-            // the HART protocol id.
-            CRTRegisterServices.Register(t, CRTRegisterServices.RTCommProtocolId.CPId_HART);
+            // the FF H1 protocol id.
+            CRTRegisterServices.Register(t, CRTRegisterServices.RTCommProtocolId.CPId_FF_H1);
         }
 
         /// <summary>FDT1.2 unregistration function!</summary>

@@ -95,6 +95,8 @@ namespace DtmMain.Tests
                 {
                     Assert.Equal(CDtmGUIControl.ProgIdId, key.OpenSubKey("ProgId").GetValue(""));
                     Assert.Equal(2, key.OpenSubKey("Implemented Categories").SubKeyCount);
+                    // the FF H1 protocol id, which the DTM's FF H1 protocol names
+                    Assert.NotNull(key.OpenSubKey(@"Implemented Categories\{036D1691-387B-11D4-86E1-00E0987270B9}"));
                 }
                 using (RegistryKey key = Registry.ClassesRoot.OpenSubKey(CDtmGUIControl.ProgIdId + @"\CLSID"))
                     Assert.Equal(Guid.Parse(CDtmGUIControl.ClassId), Guid.Parse((string)key.GetValue("")));

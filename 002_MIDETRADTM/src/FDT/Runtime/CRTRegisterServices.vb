@@ -12,13 +12,13 @@ Namespace FDT.Runtime
 
         ''' <summary>Communication protocols a DTM class can be registered for.</summary>
         Public Enum RTCommProtocolId
-            CPId_HART
+            CPId_FF_H1
         End Enum
 
         ' FDT component category of a DTM
         Private Const CATID_FDT_DTM As String = "{036D1490-387B-11D4-86E1-00E0987270B9}"
         ' FDT protocol ids, in the order of RTCommProtocolId
-        Private Shared ReadOnly m_ProtocolIds As String() = {"{036D1498-387B-11D4-86E1-00E0987270B9}"}
+        Private Shared ReadOnly m_ProtocolIds As String() = {"{036D1691-387B-11D4-86E1-00E0987270B9}"}
 
         Private Const IMPLEMENTED_CATEGORIES As String = "Implemented Categories"
 
