@@ -89,8 +89,9 @@ Public Class PacketTests
         Assert.Equal(ST.TRANSACTION_RESPONSE, p.SchemaCommType)
         p = Read("<FmsReadRequest fftypes:communicationReference=""F1""><fms:AccessSpecificationVar><fftypes:Index fdt:index=""1001""/></fms:AccessSpecificationVar><fftypes:SubIndex subIndex=""2""/></FmsReadRequest>")
         Assert.Equal("10012", p.Index & "" & p.SubIndex)
-        p = Read("<FmsWriteRequest fftypes:communicationReference=""F1""><fms:AccessSpecificationVar><fftypes:Index fdt:index=""7""/></fms:AccessSpecificationVar><fdt:CommunicationData byteArray=""FF""/></FmsWriteRequest>")
-        Assert.Equal(ST.INVOKE_REQUEST & "7255", p.SchemaCommType & p.Index & p.CommData.Bytes(0))
+        ' the same packet, a request without a SubIndex: 0
+        Assert.True(p.ReadXML(Wrap("<FmsWriteRequest fftypes:communicationReference=""F1""><fms:AccessSpecificationVar><fftypes:Index fdt:index=""7""/></fms:AccessSpecificationVar><fdt:CommunicationData byteArray=""FF""/></FmsWriteRequest>"), m_Context))
+        Assert.Equal(ST.INVOKE_REQUEST & "70255", p.SchemaCommType & p.Index & p.SubIndex & p.CommData.Bytes(0))
         Assert.Equal(ST.INVOKE_RESPONSE, Read("<FmsStandardResponse fftypes:communicationReference=""F1"" responseType=""FmsWrite""/>").SchemaCommType)
         Assert.Equal(ST.COMM_TERMINATE, Read("<FmsStandardResponse fftypes:communicationReference=""F1"" responseType=""FmsAbort""/>").SchemaCommType)
         Assert.Equal(ST.COMM_TERMINATE, Read("<Abort fftypes:communicationReference=""C1""/>").SchemaCommType)

@@ -73,6 +73,10 @@ Public Class SessionTests
         Assert.False(protocol.ReadResponseXML(context, ST.INIT_RESPONSE, Wrap("<FmsInitiateResponse fftypes:communicationReference=""""/>"), Nothing))
         Assert.True(protocol.ReadResponseXML(context, ST.INIT_RESPONSE, Wrap("<FmsInitiateResponse fftypes:communicationReference=""F1""/>"), Nothing))
         Assert.Equal("", protocol.CreateRequestXML(context, ST.INIT_REQUEST, Nothing))
+        ' a validation whose delegate cancels the connection is refused
+        protocol.SetValidation(True, New IRTCommand() {Command(context, "PRIMARY_VALUE", False)}, Sub(aProtocol As CRTCommProtocol, ByRef abCancel As Boolean) abCancel = True)
+        Assert.Contains("FmsReadRequest", protocol.CreateRequestXML(context, ST.INIT_REQUEST, Nothing))
+        Assert.False(protocol.ReadResponseXML(context, ST.INIT_RESPONSE, Wrap("<FmsReadResponse fftypes:communicationReference=""F1""><fdt:CommunicationData byteArray=""42C8000080""/></FmsReadResponse>"), Nothing))
         ' a response of another FMS connection is refused
         Dim read As CDtmCommand = Command(context, "SETUP", False)
         Assert.Contains("FmsReadRequest", protocol.CreateRequestXML(context, ST.TRANSACTION_REQUEST, read))

@@ -81,7 +81,7 @@ Namespace DeviceDTM.Business
             Return False
         End Function
 
-        Private Sub OnConnectionValidated(ByVal aProtocol As CRTCommProtocol, ByRef abAccept As Boolean)
+        Private Sub OnConnectionValidated(ByVal aProtocol As CRTCommProtocol, ByRef abCancel As Boolean)
             m_RTContext.Tracer.ReportMessage("Connection validated.", ITracer.RTSeverity.Info)
         End Sub
 

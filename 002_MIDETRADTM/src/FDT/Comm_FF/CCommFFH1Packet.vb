@@ -247,9 +247,8 @@ Namespace FDT.Comm_FF
           ' create xml document
           Dim xmlDocument As XmlDocument
           xmlDocument = .CreateDocFromXML(xmlString, False)
-          ' Only these four members are reset before parsing. Index, SubIndex, NodeId, the tags,
-          ' DeviceId and CommData keep their earlier values whenever the incoming element does not
-          ' carry them.
+          ' Only these four members are reset before parsing. Index, NodeId, the tags, DeviceId and
+          ' CommData keep their earlier values whenever the incoming element does not carry them.
           SchemaCommType = RTCommSchemaType.stNone
           ErrorInfo.Clear()
           SmStandardResponse.Clear()
@@ -327,8 +326,8 @@ Namespace FDT.Comm_FF
                 xmlNode = .SelectSingleNode(xmlElement, "fms:AccessSpecificationVar/fftypes:Index", True, Nothing)
                 Index = CInt(.ReadAttribute("fdt:index", xmlNode, vbNullString, True))
                 xmlNode = .SelectSingleNode(xmlElement, "fftypes:SubIndex", False, Nothing)
-                ' SubIndex is only updated when the element exists, so an absent SubIndex leaves
-                ' the value from an earlier packet.
+                ' An absent SubIndex is 0, as CreateXML writes it.
+                SubIndex = 0
                 If Not (xmlNode Is Nothing) Then
                   SubIndex = CInt(.ReadAttribute("subIndex", xmlNode, vbNullString, True))
                 End If
@@ -359,6 +358,7 @@ Namespace FDT.Comm_FF
                 xmlNode = .SelectSingleNode(xmlElement, "fms:AccessSpecificationVar/fftypes:Index", True, Nothing)
                 Index = CInt(.ReadAttribute("fdt:index", xmlNode, vbNullString, True))
                 xmlNode = .SelectSingleNode(xmlElement, "fftypes:SubIndex", False, Nothing)
+                SubIndex = 0
                 If Not (xmlNode Is Nothing) Then
                   SubIndex = CInt(.ReadAttribute("subIndex", xmlNode, vbNullString, True))
                 End If

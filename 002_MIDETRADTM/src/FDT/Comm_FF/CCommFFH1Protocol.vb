@@ -291,14 +291,13 @@ Namespace FDT.Comm_FF
 
                                     ' if Validation process finished, notify the communication controller object:
                                     If bOK AndAlso Not ValidationNotFinished Then
-                                        ' Stays True when no delegate is registered. The response
-                                        ' is accepted only if bCancel still holds True after the
-                                        ' delegate call.
-                                        Dim bCancel As Boolean = True
+                                        ' Stays False when no delegate is registered. The response
+                                        ' is rejected where the delegate sets bCancel.
+                                        Dim bCancel As Boolean = False
                                         If Not m_ConnectionIsValidatedDelegate Is Nothing Then
                                             m_ConnectionIsValidatedDelegate(Me, bCancel)
                                         End If
-                                        bOK = bCancel
+                                        bOK = Not bCancel
                                     End If
                                 End If
                             ElseIf (aCstExpected = CRTCommPacket.RTCommSchemaType.TRANSACTION_RESPONSE) Or _

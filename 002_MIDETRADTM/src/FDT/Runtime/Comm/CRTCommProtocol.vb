@@ -11,10 +11,10 @@ Namespace FDT.Runtime.Comm
     Public MustInherit Class CRTCommProtocol
 
         ''' <summary>
-        ''' Told when the validation has finished; the last response is accepted only where
-        ''' abAccept is still True afterwards.
+        ''' Told when the validation has finished; the last response is rejected where abCancel
+        ''' is True afterwards.
         ''' </summary>
-        Public Delegate Sub ConnectionIsValidatedDelegate(ByVal aProtocol As CRTCommProtocol, ByRef abAccept As Boolean)
+        Public Delegate Sub ConnectionIsValidatedDelegate(ByVal aProtocol As CRTCommProtocol, ByRef abCancel As Boolean)
 
         Protected m_SystemTag As String = String.Empty
         Protected m_CommunicationReference As String = String.Empty
