@@ -243,11 +243,14 @@ Public Class CRemoteLoader
                     If Not IsNothing(aobjParameters(i)) Then nValidCount += 1
                 Next
             End If
-            ' If every argument is Nothing, the method is invoked without an argument array.
+            ' An instance method runs on a new object of its class.
+            Dim objTarget As Object = Nothing
+            If Not aMethod2invoke.IsStatic Then objTarget = Activator.CreateInstance(aMethod2invoke.ReflectedType)
+            ' Arguments that are Nothing are handed on as Nothing, even when all of them are.
             If nValidCount > 0 Then
-                aobjRes = aMethod2invoke.Invoke(aMethod2invoke, aobjParameters)
+                aobjRes = aMethod2invoke.Invoke(objTarget, aobjParameters)
             Else
-                aobjRes = aMethod2invoke.Invoke(aMethod2invoke, Nothing)
+                aobjRes = aMethod2invoke.Invoke(objTarget, aobjParameters)
             End If
             Return True
         Catch err As Exception

@@ -105,6 +105,13 @@ Public Class DataModelTests
         Dim eType As TypeCode
         Assert.True(objLoader.GetMethodeReturnType(objAssembly, "CDictionaryDesc.LCIDToThreeLetterISO", eType))
         Assert.Equal(TypeCode.String, eType)
+        ' arguments that are all Nothing, and an instance method on a new object of its class
+        For Each objArgs As Object() In {New Object() {Nothing, Nothing}, New Object() {1}}
+            objRes = Nothing
+            objMethod = objLoader.GetInvokeMethode(objAssembly, "CAccessProperty.IsGranted", objArgs, Nothing)
+            Assert.True(objLoader.InvokeFunction(objMethod, objArgs, objRes))
+            Assert.Equal(True, objRes)
+        Next
         Assert.Empty(objLog.m_Messages)
     End Sub
 
