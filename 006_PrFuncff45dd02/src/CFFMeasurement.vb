@@ -34,6 +34,9 @@ Public Class CFFMeasurement
     Private Const C_LowRange As Integer = 5
     Private Const C_OutUnit As Integer = 6
 
+    ''' <summary>Position of the unit: C_OutUnit, or C_HighRange where the ranges are left out.</summary>
+    Private m_OutUnit As Integer = C_OutUnit
+
     ''' <summary>Value with the graph.</summary>
     Private m_ShowBarGraph As Boolean
 
@@ -157,6 +160,7 @@ Public Class CFFMeasurement
         ' High and low range sit at indices 4 and 5, so the bar graph is only shown with more than
         ' five arguments.
         m_ShowBarGraph = (a_args.Length > 5)
+        If Not m_ShowBarGraph Then m_OutUnit = C_HighRange
 
         'pcOutVal
         pcOutVal.AppEnv = a_env
@@ -172,7 +176,7 @@ Public Class CFFMeasurement
 
         'cpUnit
         cpUnit.AppEnv = a_env
-        cpUnit.FuncArg = a_args(C_OutUnit)
+        cpUnit.FuncArg = a_args(m_OutUnit)
         ' Hidden; it only turns the unit code into text through Proc in UpdateGUI.
         cpUnit.Visible = False
         cpUnit.Edit = a_args(C_UnitTableName).Value
@@ -213,13 +217,13 @@ Public Class CFFMeasurement
         'set language
         Me.SetLanguage(a_env.Language)
 
-        'update the GUI
-        UpdateGUI()
-
-        ' The units set by UpdateGUI are cleared again and stay empty until the next UpdateGUI.
+        ' The designer's unit texts are cleared; UpdateGUI sets the units.
         pcOutVal.Unit = ""
         cpHighRange.Unit = ""
         cpLowRange.Unit = ""
+
+        'update the GUI
+        UpdateGUI()
 
         'read the measurement
         If (Me.cbxCyclicUpdate.Enabled) Then ReadMeasurement() Else m_State = eStates.NoAction
@@ -236,7 +240,7 @@ Public Class CFFMeasurement
         Dim l_Unit As String
 
         Try
-            cpUnit.IntValue = Me.FunctionArguments(C_OutUnit).IntValue
+            cpUnit.IntValue = Me.FunctionArguments(m_OutUnit).IntValue
             l_Unit = cpUnit.Proc
         Catch ex As Exception
             ' A failed unit lookup does not stop the update; the values are shown with this
@@ -336,7 +340,7 @@ Public Class CFFMeasurement
         'make the read data
         l_RD(0) = Me.FunctionArguments(C_OutValue)
         l_RD(1) = Me.FunctionArguments(C_OutStatus)
-        l_RD(2) = Me.FunctionArguments(C_OutUnit)
+        l_RD(2) = Me.FunctionArguments(m_OutUnit)
 
         If m_ShowBarGraph Then
 

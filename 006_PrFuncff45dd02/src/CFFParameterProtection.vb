@@ -273,11 +273,14 @@ Public Class CFFParameterProtection
         'read password from textbox
         Dim password As Integer
         Try
-            ' Empty or non-numeric text falls back to 1, and that value is what gets written.
             ' MaxLength 5 keeps any digit entry within Integer range.
             password = Integer.Parse(tbx_ServicePasword.Text)
         Catch ex As Exception
-            password = 1
+            ' Empty or non-numeric text writes nothing; the user is asked to correct it.
+            AppEnvironment.ShowMessage(Translator.GetEntry("msg_PleaseCorrect"), lblHeader.Text, MessageBoxButtons.OK, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button1)
+            m_State = e_State.NoAction
+            SetControlsEnabled(True)
+            Exit Sub
         End Try
         FunctionArguments(C_Password).IntValue = password
 

@@ -165,6 +165,14 @@ Public Class CFunctionCallsTests
         Assert.Equal("0..6", CFunctionCalls.GetRangeForDeviation(Args(4.0, 10.0, 1), m_Host))
         Assert.Equal("9..55", CFunctionCalls.GetRangePlusMinusPercent(Args(50.0, 10.0, 10.0), m_Host))
         Assert.Equal("-11..-9", CFunctionCalls.GetRangePlusMinusPercent(Args(-10.0, -10.0, 10.0), m_Host))
+        ' a decimal-comma culture still gives dots
+        Dim objCulture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Assert.Equal("-5.5..0", CFunctionCalls.GetRangeForDeviation(Args(10.0, 4.5, 0), m_Host))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = objCulture
+        End Try
     End Sub
 
 End Class

@@ -76,6 +76,11 @@ Public Class PanelTests
         Assert.Equal(0, m_Host.PendingCount)
         Assert.Equal("The device is write-locked: no parameter can be written.", Assert.Single(m_Host.Messages))
         Assert.True(objPanel.pnlServicePassword.Enabled)
+        ' an empty entry writes nothing and asks for a correction
+        objPanel.btnPassword.PerformClick()
+        Assert.Equal(0, m_Host.PendingCount)
+        Assert.Equal("Please correct the parameters.", m_Host.Messages(1))
+        Assert.True(objPanel.pnlServicePassword.Enabled)
 
         m_Host.Device("ACCESS_PROTECTION") = "0"
         objPanel.tbx_ServicePasword.Text = "4711"
@@ -85,7 +90,7 @@ Public Class PanelTests
         m_Host.Answer()
         m_Host.Device("ACCESS_PROTECTION") = "32"
         m_Host.Answer()
-        Assert.Equal("The service password protection is now active.", m_Host.Messages(1))
+        Assert.Equal("The service password protection is now active.", m_Host.Messages(2))
         Assert.Equal(0, m_Password.IntValue)
     End Sub
 
@@ -108,6 +113,12 @@ Public Class PanelTests
         Assert.Equal(40.0, objPanel.ValueBar.ScaleMax)
         Assert.Equal(12.5, objPanel.ValueBar.Value)
         Assert.Equal(0, m_Host.PendingCount)
+
+        ' with the ranges left out, the unit is the fifth argument
+        Dim objPlain As CFFMeasurement = CType(CFunctionCalls.ViewMeasurement(CFunctionCallsTests.Args("UNIT_TABLE", "CBOX_ValueStatus", _
+            New CHostArgument("0", "OUT_VALUE"), New CHostArgument("0", "OUT_STATUS"), New CHostArgument("0", "OUT_UNIT")), m_Host), CFFMeasurement)
+        m_Host.Answer()
+        Assert.Equal("m3/h", objPlain.pcOutVal.Unit)
 
         ' a status or unit the lists lack
         m_Host.Device("OUT_STATUS") = "28"

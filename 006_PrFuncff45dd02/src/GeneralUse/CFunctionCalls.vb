@@ -372,16 +372,17 @@ Public Class CFunctionCalls
 
             Dim fDeviation As Single = Math.Abs(fRefVal - fOffset)
 
+            ' Commas are replaced as in GetRangePlusMinusPercent, so the range keeps its dots.
             If a_args(2).IntValue = 0 Then
-                Return CStr(-fDeviation) & "..0"
+                Return CStr(-fDeviation).Replace(",", ".") & "..0"
             Else
-                Return "0.." & CStr(fDeviation)
+                Return "0.." & CStr(fDeviation).Replace(",", ".")
             End If
         Catch ex As Exception
             If a_args(2).IntValue = 0 Then
-                Return Single.MinValue.ToString & "..0"
+                Return Single.MinValue.ToString.Replace(",", ".") & "..0"
             Else
-                Return "0.." & Single.MaxValue.ToString
+                Return "0.." & Single.MaxValue.ToString.Replace(",", ".")
             End If
         End Try
 

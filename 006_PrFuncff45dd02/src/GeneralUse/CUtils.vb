@@ -386,9 +386,8 @@ Friend Class CUtils
                     l_ValueList &= l_Table.getItem(a_Name1, i) & ":" & l_Table.getItem(a_Name2, i) & ";"
                 Next
 
-                ' This drops the trailing ";". With zero rows the string is empty, Remove throws,
-                ' and the Catch below handles it.
-                l_ValueList = l_ValueList.Remove(l_ValueList.Length - 1, 1)
+                ' This drops the trailing ";". With zero rows the list stays empty.
+                If l_ValueList <> String.Empty Then l_ValueList = l_ValueList.Remove(l_ValueList.Length - 1, 1)
             End If
 
             Return l_ValueList
