@@ -30,8 +30,7 @@ namespace LANTAVIA.Libraries.EventLog {
         additionalMsg = " Message: " + additionalMsg;
       }
 
-      // Slot {1} is labelled ExceptionType but receives ex.Message.
-      return string.Format(format, ex.Source, ex.Message, ex.TargetSite, stack, additionalMsg);
+      return string.Format(format, ex.Source, ex.GetType(), ex.TargetSite, stack, additionalMsg);
     }
 
     /// <summary>
@@ -90,7 +89,7 @@ namespace LANTAVIA.Libraries.EventLog {
       if (eventLog != null) {
         // Passes null args so Printf skips string.Format, since braces in the exception text would
         // otherwise be read as format placeholders.
-        eventLog.Report(CEventMessage.Printf(EventLogLevel.lgError, ExceptionDescription(ex, string.Empty), (object[])null));
+        eventLog.Report(CEventMessage.Printf(EventLogLevel.lgError, ExceptionDescription(ex, ex.Message), (object[])null));
       }
     }
 

@@ -536,6 +536,8 @@ namespace LANTAVIA.Libraries.Core
 
 		protected static bool IsEqualType(CVariantValue objValue1, CVariantValue objValue2)
 		{
+			if ((object)objValue1 == null || (object)objValue2 == null)
+				return false;
 			return IsEqualType(objValue1.m_Value, objValue2.m_Value);
 		}
 
@@ -630,12 +632,14 @@ namespace LANTAVIA.Libraries.Core
 
 		/// <summary>
 		/// Two null references, or two empty values, compare as equal. A single null reference
-		/// throws on member access.
+		/// is of no type, so it compares as neither equal nor ordered.
 		/// </summary>
 		protected static bool IsNullCompare(CVariantValue val1, CVariantValue val2)
 		{
 			if ((object)val1 == null && (object)val2 == null)
 				return true;
+			if ((object)val1 == null || (object)val2 == null)
+				return false;
 			if (val1.m_Value == null && val2.m_Value == null)
 				return true;
 			return false;
@@ -1333,7 +1337,7 @@ namespace LANTAVIA.Libraries.Core
 
 		public bool GetValue(ref string aValue)
 		{
-			object objValue = (string)aValue;
+			object objValue = aValue ?? string.Empty;
 			if (!GetValue(ref objValue))
 				return false;
 			aValue = (string)objValue;

@@ -55,7 +55,7 @@ namespace CoreLibraries.Tests
 			Assert.StartsWith("Source: CoreLibraries.Tests.", msg.Text);
 			Assert.Contains("bad {value}", msg.Text);
 			Assert.Contains("TraceErrorExceptionCC_DescribesTheThrownException", msg.Text);
-			Assert.DoesNotContain("Message:", msg.Text);
+			Assert.Contains(" Message: bad {value}.", msg.Text);
 		}
 	}
 }

@@ -40,6 +40,9 @@ namespace CoreLibraries.Tests
 			Assert.Equal(eConvertValue.pvTypeChanged, target.SetConvertValue(new CVariantValue("12", TypeCode.String)));
 			Assert.Equal(new CVariantValue(12, TypeCode.Byte), target);
 			Assert.Equal(eConvertValue.pvSucceeded, target.SetConvertValue((object)(byte)13));
+			// a null string asks for a string, which a number is not
+			string text = null;
+			Assert.False(target.GetValue(ref text));
 
 			CVariantValue empty = new CVariantValue(TypeCode.Empty);
 			Assert.Equal(eConvertValue.pvSucceeded, empty.SetConvertValue(new CVariantValue(2.5, TypeCode.Double)));
@@ -102,6 +105,9 @@ namespace CoreLibraries.Tests
 			Assert.Equal(eCompare.pvLess, CVariantValue.Compare(new CVariantValue(-3, TypeCode.Int16), new CVariantValue(2, TypeCode.Int16)));
 			Assert.False(new CVariantValue(TypeCode.Double) == new CVariantValue(TypeCode.Empty));
 			Assert.True(new CVariantValue(0, TypeCode.Int16).IsNull);
+			// a null reference is neither equal nor ordered
+			Assert.True(int32 != null);
+			Assert.False(int32 < null || int32 >= null || null > int32 || null <= int32);
 
 			Assert.Equal(eCompare.pvLess, CVariantValue.CompareLexicoString("10", "9"));
 			Assert.Equal(eCompare.pvGreater, CVariantValue.CompareLexicoString("abc", "ab"));
