@@ -236,22 +236,11 @@ Public Class CRemoteLoader
     ''' </summary>
     Public Function InvokeFunction(ByVal aMethod2invoke As System.Reflection.MethodInfo, ByVal aobjParameters() As Object, ByRef aobjRes As Object) As Boolean
         Try
-            Dim i As Integer
-            Dim nValidCount As Integer = 0
-            If Not IsNothing(aobjParameters) Then
-                For i = 0 To aobjParameters.Length - 1
-                    If Not IsNothing(aobjParameters(i)) Then nValidCount += 1
-                Next
-            End If
             ' An instance method runs on a new object of its class.
             Dim objTarget As Object = Nothing
             If Not aMethod2invoke.IsStatic Then objTarget = Activator.CreateInstance(aMethod2invoke.ReflectedType)
             ' Arguments that are Nothing are handed on as Nothing, even when all of them are.
-            If nValidCount > 0 Then
-                aobjRes = aMethod2invoke.Invoke(objTarget, aobjParameters)
-            Else
-                aobjRes = aMethod2invoke.Invoke(objTarget, aobjParameters)
-            End If
+            aobjRes = aMethod2invoke.Invoke(objTarget, aobjParameters)
             Return True
         Catch err As Exception
             LANTAVIA.Libraries.EventLog.CTraceLog.TraceErrorExceptionCC(m_EventLog, If(err.InnerException, err))
