@@ -17,7 +17,7 @@ namespace CoreLibraries.Tests
 			}
 		}
 
-		// Job 11: each helper reports a message of its level; with no log nothing happens.
+		// Each helper reports a message of its level; with no log nothing happens.
 		[Fact]
 		public void Tracing_ReportsEachLevelToTheLog()
 		{

@@ -9,7 +9,7 @@ namespace CoreLibraries.Tests
 {
 	public class CVariantValueTests
 	{
-		// Job 23: build, parse, convert, compare, format and bit-test typed values.
+		// Build, parse, convert, compare, format and bit-test typed values.
 		[Fact]
 		public void VariantValues_ParseConvertCompareFormat()
 		{

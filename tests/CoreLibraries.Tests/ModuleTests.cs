@@ -12,7 +12,7 @@ namespace CoreLibraries.Tests
 			}
 		}
 
-		// Job 24: the handle slot holds a GC handle whose target is set, read and freed.
+		// The handle slot holds a GC handle whose target is set, read and freed.
 		[Fact]
 		public void HandleSlot_KeepsItsTargetUntilFreed()
 		{

@@ -9,8 +9,7 @@ Imports MIDETRA.DTM.Model.DataModel
 Imports MIDETRA.DTM.PrivateFunctions
 
 ''' <summary>
-''' Jobs 13 to 17 of part 005: main tree, language tables, remote functions, access rights and
-''' function arguments.
+''' Main tree, language tables, remote functions, access rights and function arguments.
 ''' </summary>
 Public Class DataModelTests
 

@@ -32,7 +32,7 @@ namespace DtmMain.Tests
 
     public class DtmMainTests
     {
-        // job 1: the DTM builds its context from its installation folder
+        // The DTM builds its context from its installation folder
         [Fact]
         public void StartBuildsTheFFContextFromTheInstallationFolder()
         {
@@ -44,7 +44,7 @@ namespace DtmMain.Tests
             Assert.IsType<CFFProtocolFactory>(dataModel.ProtocolFactory);
         }
 
-        // job 2: the About box names the assembly version
+        // The About box names the assembly version
         [Fact]
         public void AboutShowsTheAssemblyVersion()
         {
@@ -69,7 +69,7 @@ namespace DtmMain.Tests
             Assert.Equal("MIDETRA DTM Version: " + typeof(CDtmMain).Assembly.GetName().Version, text);
         }
 
-        // job 3: the GUI control in a frame window
+        // The GUI control in a frame window
         [Fact]
         public void GuiControlShowsInTheFrameAndNamesItsAssembly()
         {
@@ -83,7 +83,7 @@ namespace DtmMain.Tests
             }
         }
 
-        // job 4: registration writes the keys that unregistration removes
+        // Registration writes the keys that unregistration removes
         [Fact]
         public void RegistrationWritesTheKeysThatUnregistrationRemoves()
         {
@@ -109,7 +109,7 @@ namespace DtmMain.Tests
             Assert.Null(Registry.ClassesRoot.OpenSubKey(CDtmGUIControl.ProgIdId));
         }
 
-        // jobs 7 and 10 from the start: a new instance reads and writes the device behind the channel
+        // A new instance reads and writes the device behind the channel
         [Fact]
         public void StartReadsAndWritesTheDeviceObjects()
         {

@@ -1,5 +1,5 @@
 ''' <summary>
-''' job 12: configuration strings to colours and fonts, icon tables, window themes and message texts
+''' Configuration strings to colours and fonts, icon tables, window themes and message texts
 ''' </summary>
 Public Class CGUIHelpersTests
 

@@ -11,7 +11,6 @@ Public Class BusinessTests
 
     Private m_Tracer As New CTestTracer()
 
-    ' job 8
     <Fact>
     Public Sub Factory_KeepsTheFFBusCategoryAndCreatesTheFFObjects()
         Dim factory As New CFFProtocolFactory()
@@ -34,7 +33,6 @@ Public Class BusinessTests
         Assert.NotSame(factory, copy.ProtocolFactory)
     End Sub
 
-    ' job 9
     <Fact>
     Public Sub DataModel_KeepsEachDeviceDataKeyItsWay()
         Dim model As CDtmDataModel = CType(NewDtm(m_Tracer, 20).DataModel, CDtmDataModel)

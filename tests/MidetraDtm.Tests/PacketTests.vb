@@ -18,7 +18,6 @@ Public Class PacketTests
         Return CType(doc.DocumentElement.FirstChild, XmlElement)
     End Function
 
-    ' job 5
     <Fact>
     Public Sub CreateXML_BuildsEachRequestFromItsForm()
         Dim packet As New CCommFFH1Packet() With {.CommunicationReference = "C1", .FmsCommunicationReference = "F1", _
@@ -67,7 +66,6 @@ Public Class PacketTests
         Return packet
     End Function
 
-    ' job 6
     <Fact>
     Public Sub ReadXML_ReadsEachElementIntoThePacket()
         Dim p As CCommFFH1Packet = Read("<ConnectResponse fftypes:communicationReference=""C1""/>")

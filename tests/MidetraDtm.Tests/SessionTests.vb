@@ -30,7 +30,6 @@ Public Class SessionTests
         Return m_Factory.CreateCommandObject(Find(aContext, astrName), abDownload, aContext, Nothing)
     End Function
 
-    ' job 7
     <Fact>
     Public Sub Session_ConnectsIdentifiesInitiatesAndDisconnects()
         Dim context As CRTContext = NewDtm(m_Tracer, 20)

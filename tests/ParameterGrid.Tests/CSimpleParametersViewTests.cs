@@ -12,7 +12,7 @@ using Xunit;
 namespace ParameterGrid.Tests
 {
 	/// <summary>
-	/// job 22: the parameter view shows a node's items and edits them by style through the notification
+	/// The parameter view shows a node's items and edits them by style through the notification
 	/// </summary>
 	public class CSimpleParametersViewTests : IDisposable
 	{

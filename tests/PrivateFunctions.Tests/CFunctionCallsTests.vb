@@ -7,7 +7,7 @@ Imports PrFunc_ff45dd02.GeneralUse
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' Jobs 18 and 19: the checks, hooks, conversions and ranges of CFunctionCalls.
+''' The checks, hooks, conversions and ranges of CFunctionCalls.
 ''' </summary>
 Public Class CFunctionCallsTests
 

@@ -3,7 +3,7 @@ Imports PrFunc_ff45dd02.GeneralUse
 Imports JALDETO.GUI.Controls
 
 ''' <summary>
-''' Jobs 20 and 21: the parameter protection and measurement panels against the test host.
+''' The parameter protection and measurement panels against the test host.
 ''' </summary>
 Public Class PanelTests
 
