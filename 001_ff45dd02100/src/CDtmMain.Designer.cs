@@ -40,9 +40,7 @@ namespace ff45dd02_1_00
 
                 if (version != null)
                 {
-                    string s;  // do not translate
-                    s = string.Format("{0}.{1}.{2}.{3}", version.Major, version.Minor, version.Build, version.Revision);
-                    viewText += s;
+                    viewText += string.Format("{0}.{1}.{2}.{3}", version.Major, version.Minor, version.Build, version.Revision);  // do not translate
                 }
                 else
                     viewText += "not yet accessible";
