@@ -162,13 +162,13 @@ Namespace FDT.Comm_FF
                                 ' Custom validation commands are sent one per call, in list order.
                                 If m_nCurrentCustomCommand < m_CustomValidationCommands.Count Then
                                     ' next custom command in line
-                                    Dim cmd As IRTCommand = CType(m_CustomValidationCommands(m_nCurrentCustomCommand), IRTCommand)
+                                    Dim cmd As IRTCommand = m_CustomValidationCommands(m_nCurrentCustomCommand)
                                     ' The index is advanced before the request is built, so
                                     ' ReadResponseXML finds the command just sent at index minus
                                     ' one. If the build fails, an empty string is returned and
                                     ' that command is not retried.
                                     m_nCurrentCustomCommand += 1
-                                    If cmd.BuildTransactionRequest(aRTContext, CType(m_FFH1CommReq, CRTCommPacket), False) Then
+                                    If cmd.BuildTransactionRequest(aRTContext, m_FFH1CommReq, False) Then
                                         sCreatedXml = m_FFH1CommReq.CreateXML(aRTContext, CRTCommPacket.RTCommSchemaType.TRANSACTION_REQUEST)
                                     End If
                                 End If
@@ -177,7 +177,7 @@ Namespace FDT.Comm_FF
                     Case CRTCommPacket.RTCommSchemaType.TRANSACTION_REQUEST, CRTCommPacket.RTCommSchemaType.INVOKE_REQUEST
                         If Not aCommand Is Nothing Then
                             FillCommData()
-                            If aCommand.BuildTransactionRequest(aRTContext, CType(m_FFH1CommReq, CRTCommPacket), (aCst = CRTCommPacket.RTCommSchemaType.INVOKE_REQUEST)) Then
+                            If aCommand.BuildTransactionRequest(aRTContext, m_FFH1CommReq, (aCst = CRTCommPacket.RTCommSchemaType.INVOKE_REQUEST)) Then
                                 sCreatedXml = m_FFH1CommReq.CreateXML(aRTContext, aCst)
                             End If
                         End If
@@ -283,8 +283,8 @@ Namespace FDT.Comm_FF
                                     If (m_DataForValidation And m_DataValidated) <> m_DataForValidation Then
                                         bOK = VerifyInitResponse(m_FFH1CommRsp)
                                     ElseIf m_nCurrentCustomCommand > 0 AndAlso m_nCurrentCustomCommand <= m_CustomValidationCommands.Count Then
-                                        Dim cmd As IRTCommand = CType(m_CustomValidationCommands(m_nCurrentCustomCommand - 1), IRTCommand)
-                                        bOK = cmd.EvaluateTransactionResponse(aRTContext, CType(m_FFH1CommRsp, CRTCommPacket), False)
+                                        Dim cmd As IRTCommand = m_CustomValidationCommands(m_nCurrentCustomCommand - 1)
+                                        bOK = cmd.EvaluateTransactionResponse(aRTContext, m_FFH1CommRsp, False)
                                     Else
                                         bOK = False
                                     End If
@@ -305,7 +305,7 @@ Namespace FDT.Comm_FF
                                 If Not aCommand Is Nothing Then
                                     ' Without a command object there is nothing to evaluate the
                                     ' response, so it is rejected.
-                                    bOK = aCommand.EvaluateTransactionResponse(aRTContext, CType(m_FFH1CommRsp, CRTCommPacket), aCstExpected = CRTCommPacket.RTCommSchemaType.INVOKE_RESPONSE)
+                                    bOK = aCommand.EvaluateTransactionResponse(aRTContext, m_FFH1CommRsp, aCstExpected = CRTCommPacket.RTCommSchemaType.INVOKE_RESPONSE)
                                 Else
                                     bOK = False
                                 End If
