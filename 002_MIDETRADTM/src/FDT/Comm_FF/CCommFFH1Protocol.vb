@@ -80,7 +80,7 @@ Namespace FDT.Comm_FF
         End Sub
 
         ''' <summary>Checks the init response and sets the device specific data m_DataValidated.</summary>
-        Protected Overridable Function VerifyInitResponse(ByVal co As CCommFFH1Packet) As Boolean
+        Protected Overridable Function VerifyInitResponse(ByVal aResponse As CCommFFH1Packet) As Boolean
             Try
             Catch Ex As Exception
             End Try
@@ -89,7 +89,7 @@ Namespace FDT.Comm_FF
         End Function
 
         ''' <summary>Points to a possible next phase of the init process.</summary>
-        Protected Overridable Sub CreateInitRequest(ByVal co As CCommFFH1Packet)
+        Protected Overridable Sub CreateInitRequest(ByVal aRequest As CCommFFH1Packet)
         End Sub
 
         ''' <summary>Offfers the possibility to add other data to validate.</summary>
@@ -128,13 +128,13 @@ Namespace FDT.Comm_FF
             Try
                 Select Case aCst
                     Case CRTCommPacket.RTCommSchemaType.CONNECT_REQUEST
-                        Dim aDm As IRTDataModel = aRTContext.DataModel
+                        Dim dataModel As IRTDataModel = aRTContext.DataModel
                         ' CInt of an unset (Nothing) value gives 0, so a missing node ID or
                         ' selector becomes 0 rather than an error.
-                        m_NodeId = CInt(aDm.DeviceData(IRTDataModel.RTDeviceDataKey.NodeId))
-                        m_VFDTag = CRTConvStr.NothingToEmptyString(CStr(aDm.DeviceData(IRTDataModel.RTDeviceDataKey.VfdTag)))
-                        m_Selector = CInt(aDm.DeviceData(IRTDataModel.RTDeviceDataKey.Selector))
-                        m_PDTag = CRTConvStr.NothingToEmptyString(CStr(aDm.DeviceData(IRTDataModel.RTDeviceDataKey.PDTag)))
+                        m_NodeId = CInt(dataModel.DeviceData(IRTDataModel.RTDeviceDataKey.NodeId))
+                        m_VFDTag = CRTConvStr.NothingToEmptyString(CStr(dataModel.DeviceData(IRTDataModel.RTDeviceDataKey.VfdTag)))
+                        m_Selector = CInt(dataModel.DeviceData(IRTDataModel.RTDeviceDataKey.Selector))
+                        m_PDTag = CRTConvStr.NothingToEmptyString(CStr(dataModel.DeviceData(IRTDataModel.RTDeviceDataKey.PDTag)))
                         m_SystemTag = aRTContext.SystemTag
                         FillCommData()
                         sCreatedXml = m_FFH1CommReq.CreateXML(aRTContext, aCst)
