@@ -52,18 +52,18 @@ Namespace DeviceDTM.Business
         ''' <summary>Creates a data model object with hardcoded FF specific data.</summary>
         Public Overrides Function CreateDataModelObject( _
                                         ByVal aRTContext As CRTContext) As CDtmDataModel
-            Dim aDtmDataModel As CDtmDataModel = Nothing
+            Dim dtmDataModel As CDtmDataModel = Nothing
             ' With no data model in the context, a fresh one is created for this factory.
             ' Otherwise the existing model is copied.
             If aRTContext.DataModel Is Nothing Then
-                aDtmDataModel = New CFFDtmDataModel(aRTContext, Me)
+                dtmDataModel = New CFFDtmDataModel(aRTContext, Me)
             Else
-                aDtmDataModel = New CFFDtmDataModel(CType(aRTContext.DataModel, CDtmDataModel))
+                dtmDataModel = New CFFDtmDataModel(CType(aRTContext.DataModel, CDtmDataModel))
                 ' The copy constructor takes no factory, so the model is pointed at this factory
                 ' here.
-                aDtmDataModel.ProtocolFactory = Me
+                dtmDataModel.ProtocolFactory = Me
             End If
-            Return aDtmDataModel
+            Return dtmDataModel
         End Function
 
         ''' <summary>Reads the module information from the database, initializes the proper communication driver and protocol for the run time context.</summary>
