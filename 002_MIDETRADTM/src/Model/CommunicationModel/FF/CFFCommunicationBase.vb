@@ -28,7 +28,7 @@ Public Class CFFCommunicationBase : Inherits CTrovisCommunicationBase
     Return New CFFCommandTable(m_ModelDatabase)
   End Function 'CreateCommandTable
 
-  'NEW: Create a command description by programm
+  ' Create a command description by programm
   Public Overrides Function CreateCommandDesc() As CCommandDesc
     Return New CFFCommandDesc(m_ModelDatabase)
   End Function 'CreateCommandDesc
