@@ -148,7 +148,7 @@ Namespace FDT.Comm_FF
                         ' the device ID is requested but not yet validated. For example,
                         ' DataForValidation=1 and DataValidated=0 gives 1 And 1 And Not 0 = 1,
                         ' which is not 0.
-                        If Me.m_PDTag = "" Or Not ((CInt(Me.m_DataForValidation) And CInt(FFH1ValidationData.irdDeviceID) And Not CInt(Me.m_DataValidated)) = 0) Then
+                        If Me.m_PDTag = "" Or Not ((Me.m_DataForValidation And FFH1ValidationData.irdDeviceID And Not Me.m_DataValidated) = 0) Then
                             m_FFH1CommReq.CommInitPhase = CCommFFH1Packet.CommInitType.citSmIdentify
                             sCreatedXml = m_FFH1CommReq.CreateXML(aRTContext, aCst)
                         ElseIf Me.m_FmsCommunicationReference = "" Then
