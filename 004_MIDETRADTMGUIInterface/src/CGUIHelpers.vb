@@ -192,9 +192,8 @@ Public Class CGUIHelpers
         If (lastrFontCfgVals.Length = 2) _
         AndAlso (IsNumeric(lastrFontCfgVals(1))) Then
             Try
-                Dim laNewFont As New Font(lastrFontCfgVals(0), _
-                                          CSng(lastrFontCfgVals(1)))
-                Return (laNewFont)
+                Return (New Font(lastrFontCfgVals(0), _
+                                 CSng(lastrFontCfgVals(1))))
             Catch ex As Exception
                 ' Font construction errors, such as a size of zero or less, return Nothing
                 ' instead of propagating. Callers must check for Nothing.
