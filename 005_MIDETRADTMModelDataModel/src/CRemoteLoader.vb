@@ -129,7 +129,6 @@ Public Class CRemoteLoader
         Try
             For Each objType As Type In aobjAssembly.GetTypes()
 
-                Dim objList As System.Collections.ArrayList = New System.Collections.ArrayList()
                 Dim objMis() As MethodInfo = objType.GetMethods(BindingFlags.Instance Or BindingFlags.Static Or BindingFlags.Public)
                 For Each objMi As MethodInfo In objMis
                     ' All methods of one type share its ReflectedType, so a namespace or class
@@ -137,8 +136,7 @@ Public Class CRemoteLoader
                     If strNamespace <> "" And Not ExamineString(objMi.ReflectedType.Namespace, strNamespace) Then Exit For
                     If strClass <> "" And Not ExamineString(objMi.ReflectedType.Name, strClass) Then Exit For
 
-                    Dim strTmpFuncName As String = objMi.Name
-                    If strTmpFuncName.CompareTo(strFuncName) = 0 Then
+                    If objMi.Name.CompareTo(strFuncName) = 0 Then
                         If objMi.ReturnType.Name.CompareTo("Void") = 0 Then
                             aType = TypeCode.Empty
                         Else
@@ -181,8 +179,7 @@ Public Class CRemoteLoader
                 For Each objMi As MethodInfo In objMis
                     If strNamespace <> "" And Not ExamineString(objMi.ReflectedType.Namespace, strNamespace) Then Exit For
                     If strClass <> "" And Not ExamineString(objMi.ReflectedType.Name, strClass) Then Exit For
-                    Dim strTmpFuncName As String = objMi.Name
-                    If strTmpFuncName.CompareTo(strFuncName) = 0 And CType(objMi, MethodBase).GetParameters().Length = nPmtCount Then
+                    If objMi.Name.CompareTo(strFuncName) = 0 And objMi.GetParameters().Length = nPmtCount Then
                         Dim dataType As TypeCode
                         If objMi.ReturnType.Name.CompareTo("Void") = 0 Then
                             dataType = TypeCode.Empty
@@ -197,15 +194,14 @@ Public Class CRemoteLoader
                 Next
                 ' Candidates are checked per type, so a method in an earlier type wins over later
                 ' ones.
-                Dim i As Integer = 0
                 For Each objMi As MethodInfo In objList
                     Dim y As Integer = 0
                     Dim bError As Boolean = False
                     ' With no parameters there is nothing to check against the arguments.
-                    If CType(objMi, MethodBase).GetParameters().Length = 0 Then
+                    If objMi.GetParameters().Length = 0 Then
                         Return objMi
                     End If
-                    For Each aobjParameterInfo As ParameterInfo In CType(objMi, MethodBase).GetParameters()
+                    For Each aobjParameterInfo As ParameterInfo In objMi.GetParameters()
                         If Not IsNothing(aobjParameters(y)) AndAlso Not aobjParameterInfo.ParameterType.IsAssignableFrom(aobjParameters(y).GetType) Then
                             LANTAVIA.Libraries.EventLog.CTraceLog.TraceErrorCC(m_EventLog, "incompatible type in function {1} with parameter {0}", y, astrFunctionName)
                             bError = True
@@ -215,7 +211,6 @@ Public Class CRemoteLoader
                     If Not bError Then
                         Return objMi
                     End If
-                    i += 1
                 Next
             Next
 
