@@ -23,23 +23,23 @@ Public Class CRemoteLoader
     End Sub
 
     ''' <summary>
-    ''' True when the dot-separated segments of aStrB equal the trailing segments of aStrA. For
-    ''' example, "A.B.C" matches "B.C" and "C" but not "X.C", and it never matches "Z.A.B.C" because
-    ''' aStrB has more segments. Nothing for aStrA counts as "".
+    ''' True when the dot-separated segments of astrLookUp equal the trailing segments of
+    ''' astrName. For example, "A.B.C" matches "B.C" and "C" but not "X.C", and it never matches
+    ''' "Z.A.B.C" because astrLookUp has more segments. Nothing for astrName counts as "".
     ''' </summary>
-    Private Function ExamineString(ByVal aStrA As String, ByVal aStrB As String) As Boolean
+    Private Function ExamineString(ByVal astrName As String, ByVal astrLookUp As String) As Boolean
         Dim delimiter As String = "."
         Dim charSeparators() As Char = delimiter.ToCharArray()
         Dim StringArray() As String = Nothing
         Dim LookUpStringArray() As String = Nothing
         Dim i As Integer, x As Integer
         Dim MatchPart As Boolean = False
-        If aStrA = Nothing Then
-            aStrA = ""
+        If astrName = Nothing Then
+            astrName = ""
         End If
         Try
-            StringArray = aStrA.Split(charSeparators)
-            LookUpStringArray = aStrB.Split(charSeparators)
+            StringArray = astrName.Split(charSeparators)
+            LookUpStringArray = astrLookUp.Split(charSeparators)
             If LookUpStringArray.Length <= StringArray.Length Then
                 x = StringArray.Length - 1
                 For i = LookUpStringArray.Length - 1 To 0 Step -1
@@ -62,14 +62,14 @@ Public Class CRemoteLoader
     ''' the rest the namespace. For example, "N1.N2.Cls.Func" gives "Func", "Cls" and "N1.N2". Parts
     ''' without a segment keep the value passed in.
     ''' </summary>
-    Private Sub SplitString(ByVal aStrA As String, ByRef aFuncName As String, ByRef aClass As String, ByRef aNameSpace As String)
+    Private Sub SplitString(ByVal astrFunctionName As String, ByRef aFuncName As String, ByRef aClass As String, ByRef aNameSpace As String)
         Dim delimiter As String = "."
         Dim charSeparators() As Char = delimiter.ToCharArray()
         Dim StringArray() As String = Nothing
         Dim i As Integer
         Dim nindex As Integer
         Try
-            StringArray = aStrA.Split(charSeparators)
+            StringArray = astrFunctionName.Split(charSeparators)
             nindex = 1
             For i = StringArray.Length To 1 Step -1
                 Select Case nindex
@@ -172,10 +172,10 @@ Public Class CRemoteLoader
         End If
         SplitString(astrFunctionName, strFuncName, strClass, strNamespace)
         Try
-            For Each atype As Type In aobjAssembly.GetTypes()
+            For Each objType As Type In aobjAssembly.GetTypes()
 
                 Dim objList As System.Collections.ArrayList = New System.Collections.ArrayList()
-                Dim objMis() As MethodInfo = atype.GetMethods(BindingFlags.Instance Or BindingFlags.Static Or BindingFlags.Public)
+                Dim objMis() As MethodInfo = objType.GetMethods(BindingFlags.Instance Or BindingFlags.Static Or BindingFlags.Public)
                 For Each objMi As MethodInfo In objMis
                     If strNamespace <> "" And Not ExamineString(objMi.ReflectedType.Namespace, strNamespace) Then Exit For
                     If strClass <> "" And Not ExamineString(objMi.ReflectedType.Name, strClass) Then Exit For
@@ -201,8 +201,8 @@ Public Class CRemoteLoader
                     If objMi.GetParameters().Length = 0 Then
                         Return objMi
                     End If
-                    For Each aobjParameterInfo As ParameterInfo In objMi.GetParameters()
-                        If Not IsNothing(aobjParameters(y)) AndAlso Not aobjParameterInfo.ParameterType.IsAssignableFrom(aobjParameters(y).GetType) Then
+                    For Each objParameterInfo As ParameterInfo In objMi.GetParameters()
+                        If Not IsNothing(aobjParameters(y)) AndAlso Not objParameterInfo.ParameterType.IsAssignableFrom(aobjParameters(y).GetType) Then
                             LANTAVIA.Libraries.EventLog.CTraceLog.TraceErrorCC(m_EventLog, "incompatible type in function {1} with parameter {0}", y, astrFunctionName)
                             bError = True
                         End If
