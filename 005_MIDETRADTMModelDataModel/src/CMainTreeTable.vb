@@ -42,7 +42,7 @@ Public Class CMainTreeTable
         Dim objNewTreeTable As CTrovisTreeTable = New CTrovisTreeTable()
         If Not objNewTreeTable.Open(aDatabase) Then Return Nothing
 
-        If Not CType(objTreeTable, CTrovisTable).[New](MAINTREE, m_gTableCols) Then Return Nothing
+        If Not objTreeTable.[New](MAINTREE, m_gTableCols) Then Return Nothing
 
         ' The root row takes this ID and parameter rows count up from it. For example, "10"
         ' gives the root ID 10 and parameter IDs 11, 12 and so on. Integer.Parse throws if the
@@ -55,18 +55,18 @@ Public Class CMainTreeTable
             New String(4) {strLastID, String.Empty, String.Empty, aMainDirTable.GetID(0), "_MAINDIRECTORY"}
         ' Each row gets its own copy, so that later edits of strRow can't reach rows already
         ' added.
-        CType(objTreeTable, CTrovisTable).AddRow(CType(strRow.Clone(), String()))
+        objTreeTable.AddRow(CType(strRow.Clone(), String()))
         ' Every parameter row is a child of the root row.
         strRow(2) = strLastID
         strRow(4) = "_MAINPARAMETER"
-        For nIndex As Integer = 0 To CType(aMainParamTable, CTrovisTable).RowCount - 1
+        For nIndex As Integer = 0 To aMainParamTable.RowCount - 1
             strRow(0) = (nID + nIndex).ToString()
             strRow(3) = aMainParamTable.GetID(nIndex)
-            CType(objTreeTable, CTrovisTable).AddRow(CType(strRow.Clone(), String()))
+            objTreeTable.AddRow(CType(strRow.Clone(), String()))
         Next
 
         ' The table is registered only after all rows exist.
-        aDatabase.AddTable(CType(objTreeTable, CDatabaseTable))
+        aDatabase.AddTable(objTreeTable)
         Return objTreeTable
     End Function
 
