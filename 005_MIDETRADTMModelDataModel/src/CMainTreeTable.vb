@@ -105,18 +105,18 @@ Public Class CDictionaryDesc
     ''' be resolved logs a warning and falls back to "deu".
     ''' </summary>
     Public Shared Function LCIDToThreeLetterISO(ByVal anLCID As Integer) As String
-        Dim astrLanguageName As String
+        Dim strLanguageName As String
 
         Try
             Dim objCulture As System.Globalization.CultureInfo = New System.Globalization.CultureInfo(anLCID)
-            astrLanguageName = objCulture.ThreeLetterISOLanguageName
+            strLanguageName = objCulture.ThreeLetterISOLanguageName
         Catch exc As Exception
             Dim strMsg As String
             strMsg = String.Format("ThreeLetterISO for LCID {0} not found using '{1}' instead", anLCID, DEFAULTLANGUAGE)
             LANTAVIA.Libraries.EventLog.CTraceLog.TraceWarning(strMsg)
-            astrLanguageName = DEFAULTLANGUAGE
+            strLanguageName = DEFAULTLANGUAGE
         End Try
-        Return astrLanguageName
+        Return strLanguageName
     End Function
 
     Public Property Database() As CTrovisDatabase
