@@ -295,12 +295,12 @@ Public Class CSeparatorArgument
     ''' combined with the base result, which adds no bits.
     ''' </summary>
     Public Overrides Function Detach(ByVal astrClient As String) As IFunctionNotify.ftEvent
-        Dim ftEvent As IFunctionNotify.ftEvent = IFunctionNotify.ftEvent.ftNothing
+        Dim ftResult As IFunctionNotify.ftEvent = IFunctionNotify.ftEvent.ftNothing
         If Not m_SeparatorFlags.IsNull Then
             m_Separator.ArgProperties = m_SeparatorFlags
-            ftEvent = IFunctionNotify.ftEvent.ftArgState
+            ftResult = IFunctionNotify.ftEvent.ftArgState
         End If
-        Return ftEvent Or MyBase.Detach(astrClient)
+        Return ftResult Or MyBase.Detach(astrClient)
     End Function
 
     Public Overrides ReadOnly Property ID() As String
