@@ -17,8 +17,8 @@ Friend Class CUtils
     Friend Shared Sub ShowException(ByVal a_MethodBase As System.Reflection.MethodBase, ByVal ex As Exception, _
     ByVal a_env As MIDETRA.DTM.PrivateFunctions.IAppEnvironment)
 
-        Dim Caption As String = "Exception occured in " & CType(a_MethodBase, System.Reflection.MemberInfo).ReflectedType.ToString & "." & CType(a_MethodBase, System.Reflection.MemberInfo).Name
-        Dim Message As String = "Exception occured in " & Chr(13) & Chr(10) & "Assembly: " & System.Reflection.Assembly.GetExecutingAssembly.ToString & Chr(13) & Chr(10) & "Function: " & CType(a_MethodBase, System.Reflection.MemberInfo).ReflectedType.ToString & "." & CType(a_MethodBase, System.Reflection.MemberInfo).Name & Chr(13) & Chr(10) & "Exception Source: " & ex.Source & Chr(13) & Chr(10) & "Exception Message: " & ex.Message
+        Dim Caption As String = "Exception occured in " & a_MethodBase.ReflectedType.ToString & "." & a_MethodBase.Name
+        Dim Message As String = "Exception occured in " & vbCrLf & "Assembly: " & System.Reflection.Assembly.GetExecutingAssembly.ToString & vbCrLf & "Function: " & a_MethodBase.ReflectedType.ToString & "." & a_MethodBase.Name & vbCrLf & "Exception Source: " & ex.Source & vbCrLf & "Exception Message: " & ex.Message
 
         a_env.ShowMessage(Message, Caption, MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
     End Sub
