@@ -141,9 +141,7 @@ Friend Class CUtils
 
             ' The round trip through GetFF_Date holds only for two-digit years, because that
             ' method takes the first 8 chars as the date.
-            Dim l_RetDateTime As String = l_StrDay & DateSep & l_StrMonth & DateSep & l_StrYear & " " & l_StrHours & TimeSep & l_StrMinutes & TimeSep & l_StrSeconds & "." & l_StrMilliSec
-
-            Return l_RetDateTime
+            Return l_StrDay & DateSep & l_StrMonth & DateSep & l_StrYear & " " & l_StrHours & TimeSep & l_StrMinutes & TimeSep & l_StrSeconds & "." & l_StrMilliSec
 
         Catch
 
@@ -157,7 +155,6 @@ Friend Class CUtils
     ''' </summary>
     Friend Shared Function GetFF_Date(ByVal a_GUIDate As String) As String
         Dim l_StrArray() As String
-        Dim l_ReturnValue As String
 
         Dim TimeSep As String = System.Globalization.CultureInfo.CurrentCulture.DateTimeFormat.TimeSeparator
         Dim DateSep As String = System.Globalization.CultureInfo.CurrentCulture.DateTimeFormat.DateSeparator
@@ -196,9 +193,7 @@ Friend Class CUtils
             Dim l_SSeconds As String = GetHexFromLong(l_CurValue, 4, True)
             ' Field order and widths match the offsets read in GetGUI_DateTime: 4+2+2+2+2+2 = 14
             ' chars.
-            l_ReturnValue = l_SSeconds & l_SMinutes & l_SHours & l_SDay & l_SMonth & l_SYear
-
-            Return l_ReturnValue
+            Return l_SSeconds & l_SMinutes & l_SHours & l_SDay & l_SMonth & l_SYear
         Catch
             Return ""
         End Try
@@ -346,11 +341,7 @@ Friend Class CUtils
             Return Nothing
         End If
 
-        Dim l_Table As CTurboDataTable
-
-        l_Table = l_DataSet.getTable(a_TableName)
-
-        Return l_Table
+        Return l_DataSet.getTable(a_TableName)
 
     End Function
 
@@ -499,7 +490,7 @@ Friend Class CUtils
 
             '   read 2 bytes into an Integer
             Try
-                Dim l_double As Integer = HexToByte(a_HexStr, a_StartPos) * CType(256, Integer) + HexToByte(a_HexStr, a_StartPos + 2)
+                Dim l_double As Integer = HexToByte(a_HexStr, a_StartPos) * 256 + HexToByte(a_HexStr, a_StartPos + 2)
                 Return l_double.ToString
             Catch ex As Exception
                 Return "0"
@@ -569,7 +560,7 @@ Friend Class CUtils
 
         ' More than 16 significant digits throws OverflowException, and empty input throws
         ' FormatException. Callers rely on their own Catch.
-        Return CType(Long.Parse(a_Hex, System.Globalization.NumberStyles.HexNumber), Long)
+        Return Long.Parse(a_Hex, System.Globalization.NumberStyles.HexNumber)
 
     End Function
 
@@ -592,8 +583,7 @@ Friend Class CUtils
             ' Truncation keeps the low-order digits: &H12345 with length 4 gives "2345".
             l_ReturnValue = l_ReturnValue.Remove(0, l_ReturnValue.Length - a_StrLen)
         Else
-            Dim l_Const As String = l_StrConst.Substring(0, a_StrLen - l_ReturnValue.Length)
-            l_ReturnValue = l_Const + l_ReturnValue
+            l_ReturnValue = l_StrConst.Substring(0, a_StrLen - l_ReturnValue.Length) + l_ReturnValue
         End If
 
         If a_MSB_Filst = False Then
