@@ -34,18 +34,18 @@ Friend Class CUtils
 
         ' A new translator is built and loaded on every call, so the current environment language
         ' is always used.
-        Dim m_translator As New CJaldetoPrivateGUITranslator(a_env)
-        m_translator.AddDictionaryFile("PrFunc_ff45dd02")
-        m_translator.RunTranslation(a_env.Language)
+        Dim l_Translator As New CJaldetoPrivateGUITranslator(a_env)
+        l_Translator.AddDictionaryFile("PrFunc_ff45dd02")
+        l_Translator.RunTranslation(a_env.Language)
 
         ' Text starting with "$" is a dictionary key. The "$" is stripped before lookup, and any
         ' other text is shown as given.
         If a_Message.StartsWith("$") Then
-            a_Message = m_translator.GetEntry(a_Message.Remove(0, 1))
+            a_Message = l_Translator.GetEntry(a_Message.Remove(0, 1))
         End If
 
         If a_Caption.StartsWith("$") Then
-            a_Caption = m_translator.GetEntry(a_Caption.Remove(0, 1))
+            a_Caption = l_Translator.GetEntry(a_Caption.Remove(0, 1))
         End If
 
         Return a_env.ShowMessage(a_Message, a_Caption, a_Btns, a_Icon, a_defaultBtn)
@@ -490,8 +490,8 @@ Friend Class CUtils
 
             '   read 2 bytes into an Integer
             Try
-                Dim l_double As Integer = HexToByte(a_HexStr, a_StartPos) * 256 + HexToByte(a_HexStr, a_StartPos + 2)
-                Return l_double.ToString
+                Dim l_Value As Integer = HexToByte(a_HexStr, a_StartPos) * 256 + HexToByte(a_HexStr, a_StartPos + 2)
+                Return l_Value.ToString
             Catch ex As Exception
                 Return "0"
             End Try
@@ -507,11 +507,11 @@ Friend Class CUtils
             Try
                 ' Long multipliers are needed because the result can reach 4294967295, beyond the
                 ' Integer range.
-                Dim l_double As Long = HexToByte(a_HexStr, a_StartPos) * CType(16777216, Long) + _
+                Dim l_Value As Long = HexToByte(a_HexStr, a_StartPos) * CType(16777216, Long) + _
                     HexToByte(a_HexStr, a_StartPos + 2) * CType(65536, Long) + _
                     HexToByte(a_HexStr, a_StartPos + 4) * CType(256, Long) + _
                     HexToByte(a_HexStr, a_StartPos + 6)
-                Return l_double.ToString
+                Return l_Value.ToString
             Catch ex As Exception
                 Return "0"
 
