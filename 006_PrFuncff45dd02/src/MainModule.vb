@@ -20,7 +20,7 @@ Friend Class CFF
     ''' <summary>Date: the year field counts from 1900, so year 0 is 1 Jan 1900.</summary>
     Friend Const RECEPTION_DATE_ZEROLEVEL As Integer = 1899
     ''' <summary>TimeOfDay: the day field counts from 1 Jan 1984, as in CUtils.GetGUI_TimeOfDay.</summary>
-    Friend Const ZEROLEVEL1779 As Integer = 1983
+    Friend Const TIME_OF_DAY_ZEROLEVEL As Integer = 1983
 End Class
 
 ''' <summary>

@@ -272,7 +272,7 @@ Public Class CFunctionCalls
                 Return sValue
             Catch ex As Exception
                 Dim A As DateTime = Nothing
-                A = A.AddYears(CFF.ZEROLEVEL1779)
+                A = A.AddYears(CFF.TIME_OF_DAY_ZEROLEVEL)
                 Return A.ToString(CUtils.GetFFTimeOfDayFormat())
             End Try
         Else

@@ -212,7 +212,7 @@ Friend Class CUtils
 
 
             ' New Date is 01.01.0001, so the base becomes 01.01.1984 00:00.
-            l_BaseDate = l_BaseDate.AddYears(1983)
+            l_BaseDate = l_BaseDate.AddYears(CFF.TIME_OF_DAY_ZEROLEVEL)
             l_Milliseconds = Long.Parse(HexTo_U32(a_TiOfDay, 0))
             l_Days = Integer.Parse(HexTo_U16(a_TiOfDay, 8))
             l_BaseDate = l_BaseDate.AddDays(l_Days)
@@ -231,7 +231,7 @@ Friend Class CUtils
         Try
 
             Dim l_BaseDate As New Date
-            l_BaseDate = l_BaseDate.AddYears(1983)
+            l_BaseDate = l_BaseDate.AddYears(CFF.TIME_OF_DAY_ZEROLEVEL)
             Dim l_InputDate As Date = Date.ParseExact(a_GUITiOfDay, GetFFTimeOfDayFormat, MainModule.NumberFormat_EN)
             ' Example: "02.01.1984 00:00:01.500" gives 1 day and 1500 ms, i.e. "000005DC" &
             ' "0001".
