@@ -244,9 +244,9 @@ Public Class CFunctionCalls
             Catch ex As Exception
                 ' A DateTime of Nothing is 1 Jan of year 1. Adding n years gives 1 Jan of year 1 +
                 ' n, which is shown when the value cannot be converted.
-                Dim A As DateTime = Nothing
-                A = A.AddYears(CFF.RECEPTION_DATE_ZEROLEVEL)
-                Return A.ToString(CUtils.GetFFDateFormat())
+                Dim dtZeroLevel As DateTime = Nothing
+                dtZeroLevel = dtZeroLevel.AddYears(CFF.RECEPTION_DATE_ZEROLEVEL)
+                Return dtZeroLevel.ToString(CUtils.GetFFDateFormat())
             End Try
         Else
             Try
@@ -271,9 +271,9 @@ Public Class CFunctionCalls
                 sValue = CUtils.GetGUI_TimeOfDay(a_args(CDateTimeConstants.nDimValueIndex).Value)
                 Return sValue
             Catch ex As Exception
-                Dim A As DateTime = Nothing
-                A = A.AddYears(CFF.TIME_OF_DAY_ZEROLEVEL)
-                Return A.ToString(CUtils.GetFFTimeOfDayFormat())
+                Dim dtZeroLevel As DateTime = Nothing
+                dtZeroLevel = dtZeroLevel.AddYears(CFF.TIME_OF_DAY_ZEROLEVEL)
+                Return dtZeroLevel.ToString(CUtils.GetFFTimeOfDayFormat())
             End Try
         Else
             Try
@@ -342,10 +342,10 @@ Public Class CFunctionCalls
                 sValue = CUtils.GetGUI_TimeStamp(a_args(CDateTimeConstants.nDimValueIndex).Value)
                 Return sValue
             Catch ex As Exception
-                Dim A As DateTime = Nothing
+                Dim dtZeroLevel As DateTime = Nothing
                 ' Year 1 plus 1971 years gives 1 Jan 1972.
-                A = A.AddYears(1970 + 1) 'FF_TIME_VALUE_Zero_level_year
-                Return A.ToString(CUtils.GetFFTimeOfDayFormat())
+                dtZeroLevel = dtZeroLevel.AddYears(1970 + 1) 'FF_TIME_VALUE_Zero_level_year
+                Return dtZeroLevel.ToString(CUtils.GetFFTimeOfDayFormat())
             End Try
         Else
             ' With no click, no conversion is done and only the error text is returned.
@@ -422,16 +422,12 @@ Public Class CFunctionCalls
 
     Public Shared Function ParameterProtection(ByVal a_args() As IFunctionArgument, ByVal a_env As IAppEnvironment) As Global.MIDETRA.DTM.PrivateFunctions.IExternGUIControl
 
-        Dim clsParameterProtection As CFFParameterProtection
-        clsParameterProtection = New CFFParameterProtection(a_args, a_env)
-        Return clsParameterProtection
+        Return New CFFParameterProtection(a_args, a_env)
     End Function
 
     Public Shared Function ViewMeasurement(ByVal a_args() As IFunctionArgument, ByVal a_env As IAppEnvironment) As Global.MIDETRA.DTM.PrivateFunctions.IExternGUIControl
 
-        Dim clsViewMeasurement As CFFMeasurement
-        clsViewMeasurement = New CFFMeasurement(a_args, a_env)
-        Return clsViewMeasurement
+        Return New CFFMeasurement(a_args, a_env)
     End Function
 End Class
 End Namespace
