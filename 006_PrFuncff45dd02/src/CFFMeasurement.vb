@@ -156,7 +156,7 @@ Public Class CFFMeasurement
 
 
         'is the reading cyclic?
-        cbxCyclicUpdate.Enabled = (Me.FunctionArguments(2).CommunicationItem <> "")
+        cbxCyclicUpdate.Enabled = (Me.FunctionArguments(C_OutValue).CommunicationItem <> "")
         ' High and low range sit at indices 4 and 5, so the bar graph is only shown with more than
         ' five arguments.
         m_ShowBarGraph = (a_args.Length > 5)
@@ -236,7 +236,7 @@ Public Class CFFMeasurement
     Private Sub UpdateGUI()
 
         ' The same data state is applied to every value shown below.
-        Dim l_DataState As CParameterControl.e_DataState = CType(-1, CParameterControl.e_DataState)
+        Dim l_DataState As CParameterControl.e_DataState = CParameterControl.e_DataState.Valid
         Dim l_Unit As String
 
         Try
@@ -451,7 +451,7 @@ Public Class CFFMeasurement
     ''' <history>	08.08.05	created</history>
     Private Sub DataToExternalControlUpdated() Handles MyBase.UpdateDataToExternalControlFinished
         'is the reading cyclic?
-        cbxCyclicUpdate.Enabled = (Me.FunctionArguments(2).CommunicationItem <> "")
+        cbxCyclicUpdate.Enabled = (Me.FunctionArguments(C_OutValue).CommunicationItem <> "")
         ' Index 2 is the output value. If it loses its communication item, unchecking the box ends
         ' the cyclic loop at the next completion.
         If Not cbxCyclicUpdate.Enabled Then cbxCyclicUpdate.Checked = False

@@ -191,7 +191,7 @@ Public Class CFFParameterProtection
         Dim row As Integer
         Dim b As Long
         prmWriteLocking.IntValue = Me.FunctionArguments.Item(C_WriteLocking).IntValue
-        prmWriteLocking.DataState = -1
+        prmWriteLocking.DataState = CParameterControl.e_DataState.Valid
         access = Me.FunctionArguments.Item(C_AccessProtection).IntValue
         For row = 0 To m_AccessProtectionInfo.Length - 1
             b = m_AccessProtectionInfo(row).BitPos
@@ -248,7 +248,7 @@ Public Class CFFParameterProtection
 
     Private Sub prmWriteLocking_Changed(ByVal Sender As JALDETO.GUI.Controls.CParameterControl) Handles prmWriteLocking.DataChangedByUser
         If Me.m_ControlInitialized Then
-            prmWriteLocking.DataState = -1
+            prmWriteLocking.DataState = CParameterControl.e_DataState.Valid
         End If
     End Sub
 
@@ -390,7 +390,7 @@ Public Class CFFParameterProtection
 
     Private Sub DataToExternalControlUpdated() Handles Me.UpdateDataToExternalControlFinished
         ' Index 1 is C_AccessProtection. Without a communication item the controls stay disabled.
-        SetControlsEnabled(Not Me.FunctionArguments(1).CommunicationItem = "")
+        SetControlsEnabled(Not Me.FunctionArguments(C_AccessProtection).CommunicationItem = "")
     End Sub
 
 #End Region
