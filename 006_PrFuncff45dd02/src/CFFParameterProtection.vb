@@ -189,15 +189,15 @@ Public Class CFFParameterProtection
     Private Sub UpdateGUI()
         Dim access As Integer
         Dim row As Integer
-        Dim b As Long
+        Dim bitMask As Long
         prmWriteLocking.IntValue = Me.FunctionArguments.Item(C_WriteLocking).IntValue
         prmWriteLocking.DataState = CParameterControl.e_DataState.Valid
         access = Me.FunctionArguments.Item(C_AccessProtection).IntValue
         For row = 0 To m_AccessProtectionInfo.Length - 1
-            b = m_AccessProtectionInfo(row).BitPos
+            bitMask = m_AccessProtectionInfo(row).BitPos
             ' Column 1 is Boolean-typed in the designer, so the cell shows whether this row's bit
             ' is set in the access value.
-            FG_Acc(row, 1) = (access And b)
+            FG_Acc(row, 1) = (access And bitMask)
         Next
     End Sub
 
