@@ -425,8 +425,8 @@ Friend Class CUtils
         If a_str.Length Mod 2 <> 0 Then Return False
         ' ToLower lets upper-case A..F pass too. An empty string returns True.
         a_str = a_str.ToLower
-        For ix16 As Integer = 0 To a_str.Length - 1
-            Dim l_CurrentChar As String = a_str.Substring(ix16, 1)
+        For i As Integer = 0 To a_str.Length - 1
+            Dim l_CurrentChar As String = a_str.Substring(i, 1)
             If l_CurrentChar < "0" OrElse l_CurrentChar > "9" Then
                 If l_CurrentChar < "a" OrElse l_CurrentChar > "f" Then
                     Return False
