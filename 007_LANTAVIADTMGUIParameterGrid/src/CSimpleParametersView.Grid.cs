@@ -10,7 +10,7 @@ using MIDETRA.DTM.GUI.Interface.Remoting;
 namespace LANTAVIA.DTM.GUI.ParameterGrid
 {
 	/// <summary>
-	/// second half of the view: its controls, the filling of the grid from the navigation node,
+	/// the view's grid: its controls, the filling of the grid from the navigation node,
 	/// the editing by parameter style and the IGUIDataControl members
 	/// </summary>
 	public partial class CSimpleParametersView
