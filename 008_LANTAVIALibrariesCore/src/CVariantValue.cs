@@ -1238,7 +1238,7 @@ namespace LANTAVIA.Libraries.Core
 		/// </summary>
 		public eConvertValue GetConvertValue(ref int nValue)
 		{
-			object objValue = (int)nValue;
+			object objValue = nValue;
 			eConvertValue res = GetConvertValue(ref objValue);
 			if (res != eConvertValue.pvFailed)
 				nValue = (int)objValue;
@@ -1247,7 +1247,7 @@ namespace LANTAVIA.Libraries.Core
 
 		public eConvertValue GetConvertValue(ref long nValue)
 		{
-			object objValue = (long)nValue;
+			object objValue = nValue;
 			eConvertValue res = GetConvertValue(ref objValue);
 			if (res != eConvertValue.pvFailed)
 				nValue = (long)objValue;
@@ -1256,7 +1256,7 @@ namespace LANTAVIA.Libraries.Core
 
 		public eConvertValue GetConvertValue(ref double fValue)
 		{
-			object objValue = (double)fValue;
+			object objValue = fValue;
 			eConvertValue res = GetConvertValue(ref objValue);
 			if (res != eConvertValue.pvFailed)
 				fValue = (double)objValue;
@@ -1283,7 +1283,7 @@ namespace LANTAVIA.Libraries.Core
 
 		public bool GetValue(ref bool aValue)
 		{
-			object objValue = (bool)aValue;
+			object objValue = aValue;
 			if (!GetValue(ref objValue))
 				return false;
 			aValue = (bool)objValue;
@@ -1292,7 +1292,7 @@ namespace LANTAVIA.Libraries.Core
 
 		public bool GetValue(ref byte aValue)
 		{
-			object objValue = (byte)aValue;
+			object objValue = aValue;
 			if (!GetValue(ref objValue))
 				return false;
 			aValue = (byte)objValue;
@@ -1301,7 +1301,7 @@ namespace LANTAVIA.Libraries.Core
 
 		public bool GetValue(ref int aValue)
 		{
-			object objValue = (int)aValue;
+			object objValue = aValue;
 			if (!GetValue(ref objValue))
 				return false;
 			aValue = (int)objValue;
@@ -1310,7 +1310,7 @@ namespace LANTAVIA.Libraries.Core
 
 		public bool GetValue(ref long aValue)
 		{
-			object objValue = (long)aValue;
+			object objValue = aValue;
 			if (!GetValue(ref objValue))
 				return false;
 			aValue = (long)objValue;
@@ -1319,7 +1319,7 @@ namespace LANTAVIA.Libraries.Core
 
 		public bool GetValue(ref float aValue)
 		{
-			object objValue = (float)aValue;
+			object objValue = aValue;
 			if (!GetValue(ref objValue))
 				return false;
 			aValue = (float)objValue;
@@ -1328,7 +1328,7 @@ namespace LANTAVIA.Libraries.Core
 
 		public bool GetValue(ref double aValue)
 		{
-			object objValue = (double)aValue;
+			object objValue = aValue;
 			if (!GetValue(ref objValue))
 				return false;
 			aValue = (double)objValue;
