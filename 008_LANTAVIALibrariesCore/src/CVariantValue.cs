@@ -93,8 +93,7 @@ namespace LANTAVIA.Libraries.Core
 		/// </summary>
 		static CVariantValue()
 		{
-			float aNaN = float.NaN;
-			CVariantValue.cNaNString = aNaN.ToString(CultureInfo.InvariantCulture);
+			CVariantValue.cNaNString = float.NaN.ToString(CultureInfo.InvariantCulture);
 
 			CVariantValue.cNegativeInfinityString = XmlConvert.ToString(float.NegativeInfinity);
 			CVariantValue.cPositiveInfinityString = XmlConvert.ToString(float.PositiveInfinity);
@@ -478,8 +477,7 @@ namespace LANTAVIA.Libraries.Core
 				return null;
 			if (type == TypeCode.String)
 				return string.Empty;
-			long nZero = 0L;
-			return Convert(nZero, type);
+			return Convert(0L, type);
 		}
 
 		/// <summary>
@@ -1590,8 +1588,7 @@ namespace LANTAVIA.Libraries.Core
 
 		public string ToPrecisionString()
 		{
-			CVariantValue aRound = RoundPrecision(this);
-			return aRound.ToString();
+			return RoundPrecision(this).ToString();
 		}
 		
 		/// <summary>
