@@ -351,23 +351,23 @@ namespace LANTAVIA.Libraries.Core
 		private static string ConvertCulture(string szValue)
 		{
 			// Verifier si on doit transformer la chaine
-			int nLastColon = szValue.LastIndexOf(",");
-			int nColon = szValue.IndexOf(",");
+			int nLastComma = szValue.LastIndexOf(",");
+			int nComma = szValue.IndexOf(",");
 			int nPoint = szValue.IndexOf(".");
 
 			bool bToChange = false;
-			if (nLastColon == -1)
+			if (nLastComma == -1)
 			{
 				bToChange = false;
 			}
-			else if (nLastColon == nColon)
+			else if (nLastComma == nComma)
 			{
 				// A single comma becomes the decimal mark unless a point comes after it.
-				bToChange = (nPoint == -1 || nPoint < nLastColon);
+				bToChange = (nPoint == -1 || nPoint < nLastComma);
 			}
 			else
 			{
-				bToChange = (nPoint != -1 && nPoint < nLastColon);
+				bToChange = (nPoint != -1 && nPoint < nLastComma);
 			}
 
 			if (bToChange == false)
@@ -377,7 +377,7 @@ namespace LANTAVIA.Libraries.Core
 			// the new decimal point as well.
 			if (nPoint != -1)
 				szValue = szValue.Replace(".", string.Empty);
-			if (nLastColon != -1)
+			if (nLastComma != -1)
 				szValue = szValue.Replace(",", ".");
 
 			return szValue;
