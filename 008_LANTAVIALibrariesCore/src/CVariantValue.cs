@@ -1436,7 +1436,7 @@ namespace LANTAVIA.Libraries.Core
 				return TypeCode.Int32;
 			}
 
-			char nDecPos = (char)0;
+			char firstSepChar = (char)0;
 			int minPos = -1;
 			int lastDecPos = -1;
 			int neighbLength = 0;
@@ -1446,13 +1446,13 @@ namespace LANTAVIA.Libraries.Core
 
 			for (int i = 0; i < szChars.Length; i++)
 			{
-				char szPos = szChars[i];
-				bool bIsDig = Char.IsDigit(szPos);
-				bool bIsDoublePoint = (szPos == '.' || szPos == ',');
+				char curChar = szChars[i];
+				bool bIsDig = Char.IsDigit(curChar);
+				bool bIsDoublePoint = (curChar == '.' || curChar == ',');
 
 				if (!bIsDig && !bIsDoublePoint)
 				{
-					if (i == 0 && (szPos == '-' || szPos == '+'))
+					if (i == 0 && (curChar == '-' || curChar == '+'))
 					{
 						hasSign = true;
 						continue;
@@ -1461,7 +1461,7 @@ namespace LANTAVIA.Libraries.Core
 					// Exponent form is accepted only with a single mantissa digit before the
 					// separator, such as "1.5E3" or "-2e-4". "12E3" returns String because
 					// minIndex is not 1.
-					if (szPos == 'E' || szPos == 'e')
+					if (curChar == 'E' || curChar == 'e')
 					{
 						if (neighbLength <= 1)
 						{
@@ -1477,10 +1477,10 @@ namespace LANTAVIA.Libraries.Core
 							if (i + 1 >= szChars.Length)
 								return TypeCode.String;
 
-							szPos = szChars[(i + 1)];
-							if (!char.IsDigit(szPos))
+							curChar = szChars[(i + 1)];
+							if (!char.IsDigit(curChar))
 							{
-								if (szPos != '-' && szPos != '+')
+								if (curChar != '-' && curChar != '+')
 									return TypeCode.String;
 								if ((i + 2) >= szChars.Length)
 									return TypeCode.String;
@@ -1504,13 +1504,13 @@ namespace LANTAVIA.Libraries.Core
 
 					if (lastDecPos == -1)
 					{
-						nDecPos = szPos;
+						firstSepChar = curChar;
 						minPos = i;
 						lastDecPos = i;
 					}
 					else
 					{
-						if (szPos == nDecPos)
+						if (curChar == firstSepChar)
 						{
 							// Each grouping separator must sit 4 characters after the previous
 							// one, that is 3 digits between them. "1.23.456" is rejected.
