@@ -19,14 +19,12 @@ Namespace DeviceDTM.Business
         Protected m_Command As CCommand
         Protected m_bDownload As Boolean
         Protected m_RtContext As CRTContext
-        Protected m_SuspendedCommandList As CCommandList
         Protected m_CommError As CRTCommPacket.RTCommErrorCode = CType(0, CRTCommPacket.RTCommErrorCode)
 
         Public Sub New(ByVal aCommand As CCommand, ByVal bDownload As Boolean, ByVal aRTContext As CRTContext, ByVal aSuspendedCommandList As CCommandList)
             m_Command = aCommand
             m_bDownload = bDownload
             m_RtContext = aRTContext
-            m_SuspendedCommandList = aSuspendedCommandList
         End Sub
 
         ''' <summary>True where the command writes (downloads) its values, False where it reads them.</summary>
@@ -52,7 +50,6 @@ Namespace DeviceDTM.Business
 
         ''' <summary>The transaction failed in the channel: the command's status carries the communication error.</summary>
         Public Sub SetCommunicationError(ByVal aCommError As CRTCommPacket.RTCommErrorCode)
-            m_CommError = aCommError
             m_Command.Status = CreateCmdStatusFromErrorCode(CInt(aCommError))
         End Sub
 

@@ -22,7 +22,6 @@ Namespace DeviceDTM.Business
         Private m_RTContext As CRTContext
         Private m_ProtocolFactory As CDtmProtocolFactory
         Private m_DeviceData As New Dictionary(Of IRTDataModel.RTDeviceDataKey, Object)
-        Private m_CommunicationBase As CTrovisCommunicationBase = Nothing
         Private m_CommunicationModule As CTrovisCommunicationModule = Nothing
 
         Public Sub New(ByVal aRTContext As CRTContext, ByVal aProtocolFactory As CDtmProtocolFactory)
@@ -100,8 +99,8 @@ Namespace DeviceDTM.Business
         Public Overridable Sub InitUDBInfo()
             Dim modelDatabase As CTrovisModelDatabase = m_RTContext.ModelDatabase
             Dim creators As CTrovisModelBase.TCreators = m_ProtocolFactory.GetDatabaseCreators()
-            m_CommunicationBase = creators.CommunicationBaseCreator(modelDatabase, modelDatabase.FileName, creators.strProtocol)
-            m_CommunicationModule = creators.CommunicationModuleCreator(m_CommunicationBase)
+            Dim communicationBase As CTrovisCommunicationBase = creators.CommunicationBaseCreator(modelDatabase, modelDatabase.FileName, creators.strProtocol)
+            m_CommunicationModule = creators.CommunicationModuleCreator(communicationBase)
             If DeviceData(IRTDataModel.RTDeviceDataKey.DeviceDbKey) Is Nothing Then
                 DeviceData(IRTDataModel.RTDeviceDataKey.DeviceDbKey) = modelDatabase.GetParameter(DeviceDataKeyToParamName(IRTDataModel.RTDeviceDataKey.DeviceDbKey))
             End If

@@ -66,14 +66,12 @@ End Class 'CCommandAddress
 ''' </summary>
 Public MustInherit Class CCommandStatus
 
-  Protected m_bHasResponseData As Boolean
   Protected m_CommunicationError As Integer = 0
   Protected m_CommunicationErrorText As String = String.Empty
   Protected m_ProtocolError As Byte() = Nothing
   Protected m_RespCodes As Byte() = Nothing
 
   Public Sub New(ByVal abHasResponseData As Boolean)
-    m_bHasResponseData = abHasResponseData
   End Sub 'New
 
   ''' <summary>

@@ -2,7 +2,6 @@ Option Strict On
 Option Explicit On
 
 Imports LANTAVIA.Libraries.EventLog
-Imports LANTAVIA.Libraries.VirtDatabase
 
 Namespace Model.CommunicationModel
 ''' <summary>

@@ -11,13 +11,9 @@ Namespace Model.CommunicationModel
 Public MustInherit Class CTrovisCommunicationBase
 
   Protected m_ModelDatabase As CTrovisModelDatabase
-  Protected m_strFileName As String
-  Protected m_strProtocol As String
 
   Protected Sub New(ByVal aDatabase As CTrovisModelDatabase, ByVal astrFileName As String, ByVal astrProtocol As String)
     m_ModelDatabase = aDatabase
-    m_strFileName = astrFileName
-    m_strProtocol = astrProtocol
   End Sub 'New
 
   Public ReadOnly Property ModelDatabase() As CTrovisModelDatabase

@@ -15,21 +15,18 @@ Public Class CTrovisModelBase
   Public Delegate Function CreateCommunicationModule(ByVal aCommunicationBase As CTrovisCommunicationBase) As CTrovisCommunicationModule
 
   ''' <summary>
-  ''' The creators of a protocol (its bus category); OtherCreators holds those a protocol may
-  ''' add, Nothing where it has none.
+  ''' The creators of a protocol (its bus category); further creators passed in are not kept.
   ''' </summary>
   Public Structure TCreators
     Public strProtocol As String
     Public CommunicationBaseCreator As CreateCommunicationBase
     Public CommunicationModuleCreator As CreateCommunicationModule
-    Public OtherCreators As [Delegate]()
 
     Public Sub New(ByVal astrProtocol As String, ByVal aCommunicationBaseCreator As CreateCommunicationBase, _
                    ByVal aCommunicationModuleCreator As CreateCommunicationModule, ByVal ParamArray aOtherCreators As [Delegate]())
       strProtocol = astrProtocol
       CommunicationBaseCreator = aCommunicationBaseCreator
       CommunicationModuleCreator = aCommunicationModuleCreator
-      OtherCreators = aOtherCreators
     End Sub 'New
   End Structure 'TCreators
 End Class 'CTrovisModelBase
