@@ -102,7 +102,6 @@ namespace LANTAVIA.DTM.GUI.ParameterGrid
 			CExternControlFrame1.Dock = DockStyle.Bottom;
 			CExternControlFrame1.Height = 200;
 			CExternControlFrame1.Name = "CExternControlFrame1";
-			ImageList1.ImageSize = new Size(16, 16);
 			//
 			//CSimpleParametersView
 			//
@@ -134,9 +133,9 @@ namespace LANTAVIA.DTM.GUI.ParameterGrid
 			if (aValueImageList != null)
 				CGUIHelpers.CopyHashTable(aValueImageList, ref m_ValueImageList);
 			if (aConfigurationEntries != null) {
-				m_GridHeaderBackcolor = ConfigColor(aConfigurationEntries, "GridHeaderBackcolor", m_GridHeaderBackcolor);
-				m_SeparatorBackcolor = ConfigColor(aConfigurationEntries, "SeparatorBackcolor", m_SeparatorBackcolor);
-				m_SeparatorForecolor = ConfigColor(aConfigurationEntries, "SeparatorForecolor", m_SeparatorForecolor);
+				m_GridHeaderBackcolor = ConfigColor(aConfigurationEntries, "GridHeaderBackcolor");
+				m_SeparatorBackcolor = ConfigColor(aConfigurationEntries, "SeparatorBackcolor");
+				m_SeparatorForecolor = ConfigColor(aConfigurationEntries, "SeparatorForecolor");
 				if (aConfigurationEntries["Font"] is string) {
 					Font lFont = CGUIHelpers.FontFromConfiguration((string)aConfigurationEntries["Font"]);
 					if (lFont != null)
@@ -145,8 +144,6 @@ namespace LANTAVIA.DTM.GUI.ParameterGrid
 			}
 			m_ComboButtonImage = DrawButtonImage("v");
 			m_ButtonExternControlImage = DrawButtonImage("...");
-			ImageList1.Images.Add(m_ComboButtonImage);
-			ImageList1.Images.Add(m_ButtonExternControlImage);
 			m_ContextMenuValues = ContextMenuValues.ShowInvisibleParameter;
 			MenuItem lItem = new MenuItem(KEY_SHOW_INVISIBLE);
 			lItem.Click += delegate {
@@ -164,11 +161,10 @@ namespace LANTAVIA.DTM.GUI.ParameterGrid
 			m_State = LifeState.Initialized;
 		}
 
-		private static Color ConfigColor(Hashtable aConfigurationEntries, string astrKey, Color aDefault)
+		private static Color ConfigColor(Hashtable aConfigurationEntries, string astrKey)
 		{
 			string lstrValue = aConfigurationEntries[astrKey] as string;
-			Color lColor = lstrValue == null ? Color.Empty : CGUIHelpers.ColorFromConfiguration(lstrValue);
-			return lColor.IsEmpty ? aDefault : lColor;
+			return lstrValue == null ? Color.Empty : CGUIHelpers.ColorFromConfiguration(lstrValue);
 		}
 
 		private static Image DrawButtonImage(string astrText)
@@ -346,7 +342,6 @@ namespace LANTAVIA.DTM.GUI.ParameterGrid
 		/// </summary>
 		private void CSimpleParametersView_Layout(object sender, LayoutEventArgs e)
 		{
-			m_ParentDock = Parent == null ? DockStyle.None : Parent.Dock;
 			if (m_AutoResizeGrid == AutoResizeGrid.Always && m_State >= LifeState.Initialized && m_State != LifeState.Disposed) {
 				SetColumnWidths();
 			} else if (m_AutoResizeGrid == AutoResizeGrid.OnceAfterShown && m_State == LifeState.Loaded && Visible) {
@@ -461,8 +456,7 @@ namespace LANTAVIA.DTM.GUI.ParameterGrid
 		{
 			m_CellExternControlRow = null;
 			SetLocked(false);
-			if (m_State != LifeState.Disposed)
-				FillGrid();
+			FillGrid();
 		}
 
 		#endregion
