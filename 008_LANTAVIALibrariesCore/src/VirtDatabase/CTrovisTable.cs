@@ -70,9 +70,8 @@ namespace LANTAVIA.Libraries.VirtDatabase
 		}
 
 		/// <summary>
-		/// One more than the greatest numeric "ID" item of every table in the table's database
-		/// (and of the table itself), so "1" for a database without IDs. Non-numeric IDs are
-		/// passed over.
+		/// One more than the greatest numeric "ID" item of every table in the table's database, so
+		/// "1" for a database without IDs. Non-numeric IDs are passed over.
 		/// </summary>
 		public static string GetUniqueID(CTrovisTable aTable)
 		{
@@ -82,8 +81,6 @@ namespace LANTAVIA.Libraries.VirtDatabase
 				foreach (DataTable table in aTable.m_Database.Tables)
 					nMax = Math.Max(nMax, MaxID(table));
 			}
-			if (aTable.m_Table != null)
-				nMax = Math.Max(nMax, MaxID(aTable.m_Table));
 			return (nMax + 1).ToString(CultureInfo.InvariantCulture);
 		}
 
