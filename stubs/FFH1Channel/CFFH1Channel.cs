@@ -79,7 +79,7 @@ namespace FFH1Channel
 					return Response("FmsInitiateResponse", m_strFmsRef, "");
 				case "FmsReadRequest":
 				case "FmsWriteRequest":
-					if (m_strFmsRef == "" || !SameRef(strRef, m_strFmsRef))
+					if (!SameRef(strRef, m_strFmsRef))
 						return CommunicationError("NotConnected", "No FMS connection " + strRef + ".");
 					int nIndex = int.Parse(((XmlElement)request.GetElementsByTagName("Index", TYPES_NS)[0]).GetAttribute("index", FDT_NS), CultureInfo.InvariantCulture);
 					if (!m_Objects.ContainsKey(nIndex))
@@ -88,7 +88,7 @@ namespace FFH1Channel
 					if (request.LocalName == "FmsReadRequest")
 						return Response("FmsReadResponse", strRef, "<fdt:CommunicationData byteArray=\"" + CRTConvStr.ByteArrayToHexStr(m_Objects[nIndex]) + "\"/>");
 					m_Objects[nIndex] = CRTConvStr.HexStrToByteArray(((XmlElement)request.GetElementsByTagName("CommunicationData", FDT_NS)[0]).GetAttribute("byteArray"), false);
-					return Response("FmsStandardResponse", strRef, "").Replace("<FmsStandardResponse ", "<FmsStandardResponse responseType=\"FmsWrite\" ");
+					return Response("FmsStandardResponse", strRef, "", " responseType=\"FmsWrite\"");
 				default:
 					return CommunicationError("NoResponse", "No service " + request.LocalName + ".");
 			}
@@ -99,9 +99,9 @@ namespace FFH1Channel
 			return strRef2 != "" && string.Equals(strRef1, strRef2, StringComparison.OrdinalIgnoreCase);
 		}
 
-		private static string Response(string strElement, string strRef, string strContent)
+		private static string Response(string strElement, string strRef, string strContent, string strAttributes = "")
 		{
-			return ROOT + "<" + strElement + " fftypes:communicationReference=\"" + SecurityElement.Escape(strRef) + "\">" + strContent + "</" + strElement + "></FDT>";
+			return ROOT + "<" + strElement + strAttributes + " fftypes:communicationReference=\"" + SecurityElement.Escape(strRef) + "\">" + strContent + "</" + strElement + "></FDT>";
 		}
 
 		private static string CommunicationError(string strError, string strDescription)
