@@ -3,14 +3,13 @@
 ''' the test answers them from Device, one at a time.
 ''' </summary>
 Public Class CTestHost
-    Implements IAppEnvironment, ICommunication, ICommunicationItemEventArgs
+    Implements IAppEnvironment, ICommunication
 
     Public Action As TCurrentAction = TCurrentAction.caf_Nothing
     Public ReadOnly Messages As New List(Of String)
     Public ReadOnly Log As New List(Of String)
     Public ReadOnly Device As New Dictionary(Of String, String)
     Private ReadOnly m_Pending As New Queue(Of Object())
-    Private m_bError As Boolean
 
     Public ReadOnly Property AppPath() As String Implements IAppEnvironment.AppPath
         Get
@@ -66,17 +65,11 @@ Public Class CTestHost
     Public Sub Answer(Optional ByVal abError As Boolean = False)
         Dim objRequest() As Object = m_Pending.Dequeue()
         Dim objItems() As IFunctionArgument = CType(objRequest(0), IFunctionArgument())
-        m_bError = abError
-        For Each objItem As IFunctionArgument In objItems
-            If abError Then Exit For
-            If CBool(objRequest(2)) Then Device(objItem.CommunicationItem) = objItem.Value Else objItem.Value = Device(objItem.CommunicationItem)
-        Next
-        CType(objRequest(1), IExternGUIControl).CommunicationFinished(Me)
+        If Not abError Then
+            For Each objItem As IFunctionArgument In objItems
+                If CBool(objRequest(2)) Then Device(objItem.CommunicationItem) = objItem.Value Else objItem.Value = Device(objItem.CommunicationItem)
+            Next
+        End If
+        CType(objRequest(1), IExternGUIControl).CommunicationFinished(New CTransaction(abError))
     End Sub
-
-    Public ReadOnly Property ErrorOccured() As Boolean Implements ICommunicationItemEventArgs.ErrorOccured
-        Get
-            Return m_bError
-        End Get
-    End Property
 End Class
